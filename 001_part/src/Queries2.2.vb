@@ -243,7 +243,7 @@ Partial Public Class Queries2
             If schemesGUID.Count > 0 Then
                 AND_WhereParam = New ArrayList
                 AND_WhereParam.Add(String.Format("SchemeGUID IN ({0})", HelpersObnorelPublic.Common.ArrayToString(schemesGUID, ",", "'", "'")))
-                AND_WhereParam.Add(String.Format("paramsType={0}", CInt(AutoprovConsts.paramsType.Scheme)))
+                AND_WhereParam.Add(String.Format("paramsType={0}", CInt(AutoprovConsts.ParamsTypes.System)))
                 AND_WhereParam.Add(String.Format("params LIKE '%\n{0}%'", Replace("\CompilerValue\AlternativeSetup", "\", "\\\\")))
                 dbData = SQL2.SELECT_FROM_TABLE(db_params, HelpersObnorelPublic.Common.ArrayToString(AND_WhereParam, " AND "), "")
                 Dim listParams As List(Of AutoprovLibs.v2.Structures.DB.Params) = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.Params)(dbData)

@@ -6,6 +6,7 @@ Partial Public Class Queries2
 
 #Region "Common"
     Public Class Common
+        Inherits HelpersObnorelPublic.Common
 
         Friend Shared Sub SetDbLog(ByVal callerFunction As String)
             HelpersObnorelPublic.SQL2.WriteDbLogs = Consts.ConfigManager.WRITE_DB_LOGS 'writing DB logs by default

@@ -6,8 +6,8 @@ Imports AutoprovLibs.AgentManagementBase
 Imports HelpersObnorelPublic
 
 Imports AutoprovLibs.v2.Structures.Schemes
-Imports AutoprovLibs.v2.Consts.Filter
-Imports AutoprovLibs.v2.Consts.ConfigManager
+Imports Consts.Filter
+Imports Consts.ConfigManager
 
 
 ''' <summary>
@@ -15,7 +15,7 @@ Imports AutoprovLibs.v2.Consts.ConfigManager
 ''' current agent.
 ''' </summary>
 Public Class SessionVars
-    Public Property FilterSchemes As Filter = New Filter()
+    Public Property FilterSchemes As Structures.Schemes.Filter = New Structures.Schemes.Filter()
     Public Property filterAccounts As Accounts
         Get
             ' IIf builds a new Accounts on every read, even when one is stored. Until a value is
@@ -42,8 +42,8 @@ Public Class SessionVars
         End Set
     End Property
     Dim _filterContacts As Contacts
-    Public Property Language As Enums.Language = Enums.Language.English
-    Public Property UploadedFiles As List(Of FileUpload.UploadedFile) = New List(Of FileUpload.UploadedFile)
+    Public Property Language As HelpersObnorelPublic.Enums.Language = HelpersObnorelPublic.Enums.Language.English
+    Public Property UploadedFiles As List(Of Structures.FileUpload.UploadedFile) = New List(Of Structures.FileUpload.UploadedFile)
 
     ' System Vars
     Dim pSys_recordsetCountSchemes As Integer = CInt(DEFAULT_COUNT_SCHEMES)
@@ -56,17 +56,17 @@ Public Class SessionVars
     Dim pSys_softwareFolderPath As String
 
 
-    Public Property agent As Structures.Agent
+    Public Property agent As HelpersObnorelPublic.Structures.Agent
         Get
             ' Created on first read and stored, so changes made to the returned agent are kept.
-            If _agent Is Nothing Then _agent = New Structures.Agent
+            If _agent Is Nothing Then _agent = New HelpersObnorelPublic.Structures.Agent
             Return _agent
         End Get
-        Set(value As Structures.Agent)
+        Set(value As HelpersObnorelPublic.Structures.Agent)
             _agent = value
         End Set
     End Property
-    Private _agent As Structures.Agent
+    Private _agent As HelpersObnorelPublic.Structures.Agent
 
 
 

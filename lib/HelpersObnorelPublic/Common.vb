@@ -1,0 +1,77 @@
+Namespace HelpersObnorelPublic
+    ''' <summary>General helpers: GUIDs, lists, dates in SQL form, strings.</summary>
+    Public Class Common
+        Private Shared ReadOnly pRandom As New Random()
+
+        Public Shared Function NewGUID(length As Integer) As String
+            Return Guid.NewGuid().ToString("N").Substring(0, Math.Min(length, 32))
+        End Function
+
+        ''' <summary>A GUID in the registry form, {xxxxxxxx-xxxx-xxxx-xxxx-xxxxxxxxxxxx}.</summary>
+        Public Shared Function NewGUID_Registry() As String
+            Return Guid.NewGuid().ToString("B").ToUpper()
+        End Function
+
+        ''' <summary>Joins the items, each between prefix and suffix, with the separator.</summary>
+        Public Shared Function ArrayToString(list As IEnumerable, separator As String, Optional prefix As String = "", Optional suffix As String = "") As String
+            Dim parts As New List(Of String)
+            If list IsNot Nothing Then
+                For Each item As Object In list
+                    parts.Add(prefix & CStr(item) & suffix)
+                Next
+            End If
+            Return String.Join(separator, parts)
+        End Function
+
+        Public Shared Function StringToArrayList(text As String, separator As String, itemType As Type) As ArrayList
+            Dim list As New ArrayList
+            For Each item As String In If(text, "").Split(New String() {separator}, StringSplitOptions.RemoveEmptyEntries)
+                list.Add(Convert.ChangeType(item, itemType))
+            Next
+            Return list
+        End Function
+
+        Public Shared Function StringsEqual(a As String, b As String) As Boolean
+            Return String.Equals(a, b, StringComparison.InvariantCultureIgnoreCase)
+        End Function
+
+        Public Shared Function MySqlDate(d As Date, Optional withTime As Boolean = True) As String
+            Return d.ToString(If(withTime, "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd"), Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        Public Shared Function OleDbDate(d As Date, Optional withTime As Boolean = True) As String
+            Return d.ToString(If(withTime, "MM\/dd\/yyyy HH:mm:ss", "MM\/dd\/yyyy"), Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        Public Shared Function SQLiteDate(d As Date) As String
+            Return d.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>The value, or the type's default when it is Nothing or DBNull.</summary>
+        Public Shared Function NotNullValue(value As Object, valueType As Type) As Object
+            If value Is Nothing OrElse IsDBNull(value) Then
+                If valueType Is GetType(String) Then Return ""
+                If valueType Is GetType(Date) Then Return #12/31/1899#
+                Return Activator.CreateInstance(valueType)
+            End If
+            Return Convert.ChangeType(value, valueType)
+        End Function
+
+        ''' <summary>A random whole number from min to max, both included.</summary>
+        Public Shared Function GetRandomNumber(min As Integer, max As Integer) As Integer
+            SyncLock pRandom
+                Return pRandom.Next(min, max + 1)
+            End SyncLock
+        End Function
+
+        Public Shared Function GetRandomString(length As Integer, type As Enums.RamdomType) As String
+            Dim chars As String = "0123456789"
+            If type = Enums.RamdomType.AnyChar Then chars = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789"
+            Dim sb As New Text.StringBuilder
+            For i As Integer = 1 To length
+                sb.Append(chars(GetRandomNumber(0, chars.Length - 1)))
+            Next
+            Return sb.ToString
+        End Function
+    End Class
+End Namespace
