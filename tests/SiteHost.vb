@@ -37,11 +37,28 @@ Public Class SiteHost
         Private ReadOnly pMethod, pContentType, pCookies As String
         Private ReadOnly pBody As Byte()
         Private ReadOnly pOut As New IO.MemoryStream
+        Private ReadOnly pPage As String
 
         Public Sub New(method As String, path As String, query As String, contentType As String, body As Byte(), cookies As String)
             MyBase.New(path.TrimStart("/"c), query, New IO.StringWriter)
-            pMethod = method : pContentType = contentType : pBody = body : pCookies = cookies
+            pMethod = method : pContentType = contentType : pBody = body : pCookies = cookies : pPage = path.TrimStart("/"c)
         End Sub
+
+        Public Overrides Function GetUriPath() As String
+            Return "/" & pPage
+        End Function
+
+        Public Overrides Function GetFilePath() As String
+            Return "/" & pPage
+        End Function
+
+        Public Overrides Function GetPathInfo() As String
+            Return ""
+        End Function
+
+        Public Overrides Function GetFilePathTranslated() As String
+            Return IO.Path.Combine(GetAppPathTranslated(), pPage)
+        End Function
 
         Public Overrides Function GetHttpVerbName() As String
             Return pMethod
