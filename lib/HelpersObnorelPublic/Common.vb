@@ -73,5 +73,57 @@ Namespace HelpersObnorelPublic
             Next
             Return sb.ToString
         End Function
+
+        Public Shared Function FormatDate(d As Date, withTime As Boolean) As String
+            Return d.ToString(If(withTime, "dd.MM.yyyy HH:mm", "dd.MM.yyyy"), Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>A size in bytes as text in B, KB, MB or GB; withDecimals gives two decimals above bytes.</summary>
+        Public Shared Function GetFileSize(size As Double, withDecimals As Boolean) As String
+            Dim units As String() = {"B", "KB", "MB", "GB"}
+            Dim i As Integer = 0
+            Do While size >= 1024 AndAlso i < units.Length - 1
+                size /= 1024
+                i += 1
+            Loop
+            Return size.ToString(If(withDecimals AndAlso i > 0, "0.00", "0"), Globalization.CultureInfo.InvariantCulture) & " " & units(i)
+        End Function
+
+        ''' <summary>The number in the text, with "." or "," as decimal separator; 0 when there is none.</summary>
+        Public Shared Function StringToDouble(text As String) As Double
+            Dim value As Double
+            Double.TryParse(If(text, "").Trim.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, value)
+            Return value
+        End Function
+
+        ''' <summary>Whether text contains part, ignoring case.</summary>
+        Public Shared Function StringsContains(text As String, part As String) As Boolean
+            Return If(text, "").IndexOf(part, StringComparison.InvariantCultureIgnoreCase) >= 0
+        End Function
+
+        ''' <summary>
+        ''' This machine's CPU ids. From /proc/cpuinfo: its Serial line where there is one, else one id
+        ''' per physical CPU of its physical id, vendor, family, model and stepping (on ARM: implementer,
+        ''' architecture, variant, part and revision). Elsewhere: PROCESSOR_IDENTIFIER.
+        ''' </summary>
+        Public Shared Function GetCPUID() As String()
+            If Not IO.File.Exists("/proc/cpuinfo") Then Return {Environment.GetEnvironmentVariable("PROCESSOR_IDENTIFIER")}
+            Dim keys As String() = {"physical id", "vendor_id", "cpu family", "model", "stepping",
+                                    "CPU implementer", "CPU architecture", "CPU variant", "CPU part", "CPU revision"}
+            Dim ids As New List(Of String)
+            For Each block As String In IO.File.ReadAllText("/proc/cpuinfo").Split(New String() {vbLf & vbLf}, StringSplitOptions.RemoveEmptyEntries)
+                Dim values As New List(Of String)
+                For Each line As String In block.Split(CChar(vbLf))
+                    Dim i As Integer = line.IndexOf(":"c)
+                    If i < 0 Then Continue For
+                    Dim key As String = line.Substring(0, i).Trim
+                    If key = "Serial" Then Return {line.Substring(i + 1).Trim}
+                    If keys.Contains(key) Then values.Add(line.Substring(i + 1).Trim)
+                Next
+                Dim id As String = String.Join("-", values)
+                If id <> "" AndAlso Not ids.Contains(id) Then ids.Add(id)
+            Next
+            Return ids.ToArray
+        End Function
     End Class
 End Namespace

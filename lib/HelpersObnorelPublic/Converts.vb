@@ -11,5 +11,10 @@ Namespace HelpersObnorelPublic
             If sortByValue Then dt.DefaultView.Sort = "value ASC" : dt = dt.DefaultView.ToTable()
             Return dt
         End Function
+
+        ''' <summary>The local time of a Unix time stamp in milliseconds (as JavaScript gives it, e.g. File.lastModified).</summary>
+        Public Shared Function UnixTimeStamp2Date(milliseconds As Double) As Date
+            Return New DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc).AddMilliseconds(milliseconds).ToLocalTime()
+        End Function
     End Class
 End Namespace

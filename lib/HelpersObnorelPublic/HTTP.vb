@@ -21,5 +21,30 @@ Namespace HelpersObnorelPublic
             response.Write(text)
             response.End()
         End Sub
+
+        ''' <summary>How ResponseBYTE sends a file: each as a download; ForceDownload as octet-stream whatever the file is.</summary>
+        Public Enum ResponseType
+            Attachment
+            Download
+            ForceDownload
+        End Enum
+
+        ''' <summary>
+        ''' Sends the bytes as a file download and ends the response. contentType Nothing takes the
+        ''' type of the file name's extension; noCache forbids caching; utf8FileName adds the RFC 5987
+        ''' UTF-8 form of the name, for names beyond ASCII.
+        ''' </summary>
+        Public Shared Sub ResponseBYTE(data As Byte(), fileName As String, Optional type As ResponseType = ResponseType.Attachment,
+                                       Optional contentType As String = Nothing, Optional noCache As Boolean = False, Optional utf8FileName As Boolean = False)
+            Dim response As HttpResponse = HttpContext.Current.Response
+            response.Clear()
+            response.ContentType = If(type = ResponseType.ForceDownload, "application/octet-stream", If(contentType, MimeMapping.GetMimeMapping(fileName)))
+            Dim disposition As String = String.Format("attachment; filename=""{0}""", fileName.Replace("""", ""))
+            If utf8FileName Then disposition &= "; filename*=UTF-8''" & Uri.EscapeDataString(fileName)
+            response.AddHeader("Content-Disposition", disposition)
+            If noCache Then response.Cache.SetCacheability(HttpCacheability.NoCache)
+            If data IsNot Nothing Then response.BinaryWrite(data)
+            response.End()
+        End Sub
     End Class
 End Namespace
