@@ -22,7 +22,7 @@ Public Class Site
     End Property
 
     Public Sub New()
-        Me.New("autoprov_test", 3306)
+        Me.New("autoprov_test_" & Guid.NewGuid().ToString("N").Substring(0, 8), 3306)
     End Sub
 
     Friend Sub New(database As String, port As Integer)
@@ -48,6 +48,7 @@ Public Class Site
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
+            Db.Execute("", String.Format("DROP DATABASE IF EXISTS `{0}`", Database))
             Directory.Delete(Folder, True)
         Catch
         End Try

@@ -24,7 +24,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub WithoutTheDatabaseAPageShowsTheDetailedError()
-        Using down As New Site("autoprov_test_down", 1)
+        Using down As New Site("autoprov_test_down_" & Guid.NewGuid().ToString("N").Substring(0, 8), 1)
             Dim r = New Browser(down).Get("/index.aspx")
 
             Assert.Contains("Data base is not accessible!", r.Text)
