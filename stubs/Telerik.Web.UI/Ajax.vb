@@ -30,7 +30,8 @@ Public Class RadAjaxManager
         End Get
     End Property
 
-    ' Client side: __doPostBack('<UniqueID>', argument) raises AjaxRequest with that argument.
+    ' Client side: $find('<ClientID>').ajaxRequest(argument), or __doPostBack('<UniqueID>', argument),
+    ' raises AjaxRequest with that argument.
     Public Sub RaisePostBackEvent(eventArgument As String) Implements IPostBackEventHandler.RaisePostBackEvent
         RaiseEvent AjaxRequest(Me, New AjaxRequestEventArgs(eventArgument))
     End Sub
@@ -38,15 +39,30 @@ Public Class RadAjaxManager
     Protected Overrides Sub OnPreRender(e As EventArgs)
         MyBase.OnPreRender(e)
         Page.ClientScript.GetPostBackEventReference(Me, "")
+        ClientObjects.Register(Page)
         If _responseScripts.Count > 0 Then
             Page.ClientScript.RegisterStartupScript(GetType(RadAjaxManager), UniqueID, String.Join(Environment.NewLine, _responseScripts), True)
         End If
     End Sub
 
     Protected Overrides Sub Render(writer As HtmlTextWriter)
-        writer.Write("<div id=""{0}"" style=""display:none""></div>", ClientID)
+        writer.Write("<div id=""{0}"" data-radajaxmanager=""{1}"" style=""display:none""></div>", ClientID, UniqueID)
     End Sub
 End Class
+
+' $find(clientID) in the page's script gives a small client object for a combo (get_value, get_text),
+' the AJAX manager (ajaxRequest(argument): a postback raising AjaxRequest) or a grid
+' (get_masterTableView().rebind(): a postback rebinding it).
+Friend Module ClientObjects
+    Sub Register(page As Page)
+        page.ClientScript.RegisterStartupScript(GetType(ClientObjects), "find",
+            "(function(){var f=window.$find;window.$find=function(id){var e=document.getElementById(id);" &
+            "if(e&&e.getAttribute('data-radcombobox'))return{get_value:function(){return e.value},get_text:function(){return e.selectedIndex<0?'':e.options[e.selectedIndex].text}};" &
+            "if(e&&e.getAttribute('data-radajaxmanager'))return{ajaxRequest:function(a){__doPostBack(e.getAttribute('data-radajaxmanager'),a)},ajaxRequestWithTarget:function(t,a){__doPostBack(t,a)}};" &
+            "if(e&&e.getAttribute('data-radgrid'))return{get_masterTableView:function(){return{rebind:function(){__doPostBack(e.getAttribute('data-radgrid'),'RebindGrid')}}}};" &
+            "return f?f.apply(this,arguments):null;};})();", True)
+    End Sub
+End Module
 
 Public Class AjaxRequestEventArgs
     Inherits EventArgs
