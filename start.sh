@@ -7,6 +7,7 @@ missing=""
 command -v mono >/dev/null || missing="$missing mono-devel"
 command -v fastcgi-mono-server4 >/dev/null || missing="$missing mono-fastcgi-server4"
 command -v nginx >/dev/null || missing="$missing nginx-light"
+command -v chromium >/dev/null || missing="$missing chromium"
 command -v mysqld >/dev/null || command -v mariadbd >/dev/null || missing="$missing mariadb-server"
 if [ -n "$missing" ]; then
     apt-get update -qq

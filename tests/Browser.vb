@@ -21,7 +21,8 @@ Public Class Browser
 
     ''' <summary>Posts the fields url-encoded.</summary>
     Public Function Post(url As String, fields As Dictionary(Of String, String)) As SiteResponse
-        Dim body As String = String.Join("&", fields.Select(Function(f) Uri.EscapeDataString(f.Key) & "=" & Uri.EscapeDataString(If(f.Value, ""))))
+        ' WebUtility.UrlEncode: Uri.EscapeDataString refuses strings above 32766 characters (a large view state).
+        Dim body As String = String.Join("&", fields.Select(Function(f) System.Net.WebUtility.UrlEncode(f.Key) & "=" & System.Net.WebUtility.UrlEncode(If(f.Value, ""))))
         Return Send("POST", url, "application/x-www-form-urlencoded", System.Text.Encoding.UTF8.GetBytes(body))
     End Function
 

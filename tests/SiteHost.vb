@@ -17,10 +17,11 @@ Public Class SiteHost
     End Function
 
     ''' <summary>Puts a licence of the test's own into application state, as the licence page does after an upload.</summary>
-    Public Sub SetLicence(customerGUID As String, licensingEnabled As Boolean)
+    Public Sub SetLicence(customerGUID As String, licensingEnabled As Boolean, Optional enableBranding As Boolean = False)
         Dim lic As New AutoprovLibs.ServerLicense.Lic(False, False, "")
         lic.customerGUID = customerGUID
         lic.Licensing.Enabled = licensingEnabled
+        lic.enableBranding = enableBranding
         Dim factoryType As Type = GetType(HttpApplication).Assembly.GetType("System.Web.HttpApplicationFactory")
         Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
         Dim factory As Object = factoryType.GetFields(flags).First(Function(f) f.FieldType Is factoryType).GetValue(Nothing)

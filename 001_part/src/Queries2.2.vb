@@ -117,7 +117,7 @@ Partial Public Class Queries2
         Public Shared Function TryDeleteAgent(agentGUID As String) As Boolean
             Dim dt As DataTable = GetAgents(True, "")
 
-            Dim select_ As String = String.Format("GUID<>'{0}' AND IsActive=1 AND AgentType={1}", agentGUID, CInt(Sessao.Common.EnumAgentType.SuperAdmin))
+            Dim select_ As String = String.Format("GUID<>'{0}' AND active=1 AND isSuperAdmin={1}", agentGUID, CInt(Sessao.Common.EnumAgentType.SuperAdmin))
 
             Dim resultRows() As DataRow = dt.Select(select_)
 
@@ -181,7 +181,7 @@ Partial Public Class Queries2
         Private Shared Sub UpdateSchemesTable(licenseBrands As List(Of AutoprovLibs.ServerLicense.LicBrand), softwareFolderPath As String)
             Dim condBase As String = "isBrand=0 AND brandId=0"
 
-            If SQL2.SELECT_COUNT_FROM_TABLE(db_schemes, condBase) > 0 Then
+            If licenseBrands.Count > 0 AndAlso SQL2.SELECT_COUNT_FROM_TABLE(db_schemes, condBase) > 0 Then
                 SQL2.ExecuteCommand(String.Format("UPDATE {0} SET brandId={1} WHERE {2}", db_schemes, licenseBrands(0).BrandID, condBase))
             End If
 

@@ -83,7 +83,7 @@ Partial Public Class Queries2
                 sql.Append(" GROUP BY TimeSlice")
                 sql.Append(" ORDER BY TimeSlice ASC")
 
-                Dim ds As DataTable = SQL2.GetDataTable(sql)  'Poll counter grouped by TimeSlices (Interval minutes) with TimeSlice in Seconds since 1970
+                Dim ds As DataTable = SQL2.GetDataTable(sql)  'Poll counter grouped by TimeSlices (Interval seconds) with TimeSlice in Seconds since 1970
                 Dim temps = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.poll_counter_temp)(ds)
                 Dim results As New List(Of AutoprovLibs.v2.Structures.DB.poll_counter)
 
@@ -94,7 +94,8 @@ Partial Public Class Queries2
                                 .TimeSlice = New Date(1970, 1, 1).AddSeconds(rowtemp.TimeSlice)})
                 Next
 
-                Dim minDate As Date = Now.AddHours(-periodHours)
+                ' The empty slices get a zero row: from the first slice end (seconds since 1970) of the period on.
+                Dim minDate As Date = New Date(1970, 1, 1).AddSeconds(Math.Ceiling((Now.AddHours(-periodHours) - New Date(1970, 1, 1)).TotalSeconds / interval) * interval)
                 Dim theDate As Date = minDate
                 Do Until theDate >= Now
                     Dim idx = results.Find(Function(x) x.TimeSlice = theDate)
@@ -103,7 +104,7 @@ Partial Public Class Queries2
                                     .TimeSlice = theDate})
                     End If
 
-                    theDate = theDate.AddMinutes(interval)
+                    theDate = theDate.AddSeconds(interval)
                 Loop
 
                 results = results.OrderBy(Function(x) x.TimeSlice).ToList

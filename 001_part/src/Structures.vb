@@ -284,6 +284,8 @@ Public Class Structures
      File_too_big
      File_already_exists
      try_catch
+     FileAlreadyOnList = File_already_exists
+     Exception = try_catch
     End Enum
     Public Class [Error]
      Public ErrorTypeString As String
@@ -333,6 +335,9 @@ Public Class Structures
      File_too_big
      File_already_exists
      try_catch
+     SessionNotSpecified = Scheme_GUID_not_decalred
+     NoFilesOnList = No_files_to_upload
+     UncaughtException = try_catch
     End Enum
     Public Class [Error]
      Public ErrorTypeString As String

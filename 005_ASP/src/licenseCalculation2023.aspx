@@ -1,4 +1,4 @@
-<%@ Page Title="" Language="VB" MasterPageFile="~/editor/builder/mp_editor.master" AutoEventWireup="false" CodeFile="licenseCalculation2023.aspx.vb" Inherits="editor_licensing_licenseCalculation2023" ValidateRequestMode="Disabled" %>
+<%@ Page Title="" Language="VB" MasterPageFile="~/editor/builder/mp_editor.master" AutoEventWireup="false" CodeBehind="licenseCalculation2023.aspx.vb" Inherits="editor_licensing_licenseCalculation2023" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="cph_01" Runat="Server">
 
     <style>

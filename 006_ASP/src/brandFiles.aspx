@@ -1,4 +1,5 @@
-<%@ Page Language="VB" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" debug="true" ValidateRequestMode="Disabled" CodeFile="brandFiles.aspx.vb" Inherits="editor_phone_params_brandFiles" %>
+<%@ Page Language="VB" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" debug="true" CodeBehind="brandFiles.aspx.vb" Inherits="editor_phone_params_brandFiles" %>
+<%@ Register Assembly="Telerik.Web.UI" Namespace="Telerik.Web.UI" TagPrefix="telerik" %>
 
 <asp:Content ID="Content1" runat="server" ContentPlaceHolderID="cph_01">
 	

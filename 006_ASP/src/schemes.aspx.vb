@@ -472,7 +472,7 @@ Partial Class editor_phone_params_schemes
                 .Description = _description,
                 .BrandId = _brandId,
                 .IsSuperAdmin = _isSuperAdmin,
-                .AllowedSchemeGUIDs = vars.agent.Schemes,
+                .AllowedSchemeGUIDs = New ArrayList(vars.agent.Schemes),
                 .OnlyThisAgentGUID = _onlyThisAgentGUID,
                 .SkipLicenseDateCheck = _SkipLicenseDateCheck,
                 .Deleted = _deleted
@@ -500,7 +500,7 @@ Partial Class editor_phone_params_schemes
                 .IsBrand = _isBrand,
                 .AlphaIndex = _alphaIndex,
                 .IsSuperAdmin = _isSuperAdmin,
-                .AllowedSchemeGUIDs = vars.agent.Schemes
+                .AllowedSchemeGUIDs = New ArrayList(vars.agent.Schemes)
             }
         End With
     End Sub
@@ -657,7 +657,7 @@ Partial Class editor_phone_params_schemes
     End Sub
 
     Protected Sub rGrid_NeedDataSource(ByVal source As Object, ByVal e As Telerik.Web.UI.GridNeedDataSourceEventArgs) Handles rGrid.NeedDataSource
-        Dim dtSourceData As DataTable
+        Dim dtSourceData As List(Of AutoprovLibs.v2.Structures.DB.Scheme)
         Dim spath_schemesVersions As String
 
         spath_schemesVersions = System.IO.Path.Combine(vars.sys_softwareFolderPath, "Setups\")

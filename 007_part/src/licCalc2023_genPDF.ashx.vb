@@ -350,10 +350,10 @@ Public Class licCalc2023_genPDF
         PDF.Layout.Header.ShowOnEveryPage = False
         PDF.Layout.Header.Height = 24
         PDF.Layout.Header.Content = HTML.RenderControl(Rendering.WriteDocumentHeader(calcMonth, _
-            customerValue, _
             customerText, _
-            schemeValue, _
+            customerValue, _
             schemeText, _
+            schemeValue, _
             LICIDs.Count, _
             LICIDs.Count))
 

@@ -1,4 +1,4 @@
-<%@ Page Language="VB" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" CodeFile="statsDEV.aspx.vb" Inherits="editor_stats_statsDEV" Title="" ValidateRequest="false" %>
+<%@ Page Language="VB" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" CodeBehind="statsDEV.aspx.vb" Inherits="editor_stats_statsDEV" Title="" ValidateRequest="false" %>
 <%@ Register Assembly="Telerik.Web.UI" Namespace="Telerik.Web.UI" TagPrefix="telerik" %>
 
 <asp:Content ID="Content1" ContentPlaceHolderID="cph_01" Runat="Server">

@@ -148,7 +148,7 @@ Partial Class editor_system_GlobalIPRestriction
     End Sub
 
     Private Sub LoadValues()
-        Dim lV_globalIPRestriction As Structures.DB.Global_IP_Restrictions = Queries.Global.Get_Global_IP_Restriction( _
+        Dim lV_globalIPRestriction As AutoprovLibs.v2.Structures.DB.Global_IP_Restrictions = Queries.Global.Get_Global_IP_Restriction( _
                 pGUID
         )
 

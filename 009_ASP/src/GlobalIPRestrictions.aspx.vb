@@ -162,7 +162,7 @@ Partial Class editor_system_GlobalIPRestrictions
             ' the add-new row is hidden.
             .CommandItemDisplay = CType(IIf(pRightEdit, Telerik.Web.UI.GridCommandItemDisplay.Top, Telerik.Web.UI.GridCommandItemDisplay.None), Telerik.Web.UI.GridCommandItemDisplay)
             .EditFormSettings.EditFormType = Telerik.Web.UI.GridEditFormType.WebUserControl
-            .EditFormSettings.UserControlName = "~/editor/system/globalIPRestriction.ascx"
+            .EditFormSettings.UserControlName = "~/editor/system/GlobalIPRestriction.ascx"
         End With
 
         ' Cols is Shared and this runs on every request, so without the clear the columns would

@@ -457,6 +457,7 @@ Public Class editor_system_license
                 Select Case _fExt
                     Case ".lic"
                         ' SaveAs overwrites the existing license file.
+                        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(AutoprovLibs.ServerLicense.Lic.LicenseFilePath))
                         _files(0).SaveAs(IO.Path.Combine("C:\NinjaAutoprovAppData\", "licence.lic"))
 
                         ' The lock stops other requests from reading the application variable

@@ -30,6 +30,11 @@ Namespace AutoprovConsts
         Message = 0
     End Enum
 
+    ''' <summary>What a message goes to (Helpers.RadWindow's showMessageEditor).</summary>
+    Public Enum enuContactsType
+        scheme = 0
+    End Enum
+
     Public Enum RequestType
         requestLicense = 0
         requestTermination = 1

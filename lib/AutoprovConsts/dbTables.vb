@@ -48,6 +48,7 @@ Namespace AutoprovConsts
         license_calculation_cisco2023_pdf
         GlobalIPRestrictions
         sync_phoneIds_deletes
+        pollReload
 
         ' Scheme rows: Queries2.3 (tSchemes), 006 schemes.aspx (tblScheme), Licensing.vb joins
         ' (extern_schemes: GUID, Description, IsBrand) and Queries2_2 GetActivePollsCounts

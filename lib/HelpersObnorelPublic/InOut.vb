@@ -34,6 +34,18 @@ Namespace HelpersObnorelPublic
             End Try
         End Function
 
+        ''' <summary>The first length bytes of the stream.</summary>
+        Public Shared Function StreamToByteArray(stream As IO.Stream, length As Integer) As Byte()
+            Dim bytes(length - 1) As Byte
+            Dim read As Integer = 0
+            Do While read < length
+                Dim n As Integer = stream.Read(bytes, read, length - read)
+                If n = 0 Then Exit Do
+                read += n
+            Loop
+            Return bytes
+        End Function
+
         Public Shared Function DeleteDirectory(path As String) As Boolean
             Try
                 If IO.Directory.Exists(path) Then IO.Directory.Delete(path, True)

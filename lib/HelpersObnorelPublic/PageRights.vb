@@ -19,6 +19,15 @@ Namespace HelpersObnorelPublic
             response.End()
         End Sub
 
+        ''' <summary>Hides all the controls of the page's form and shows the message (HTML) instead.</summary>
+        Public Shared Sub ClearPageControls(message As String)
+            Dim form As UI.HtmlControls.HtmlForm = CType(HttpContext.Current.Handler, UI.Page).Form
+            For Each c As UI.Control In form.Controls
+                c.Visible = False
+            Next
+            form.Controls.Add(New UI.LiteralControl(message))
+        End Sub
+
         ''' <summary>The same with the numbers of the show and edit rights.</summary>
         Public Shared Sub HasPageRights(agent As Structures.Agent, rightShow As Integer, rightEdit As Integer, message As String, editControls As Object)
             HasPageRights(agent, HasRight(agent, rightShow), HasRight(agent, rightEdit), message, editControls)

@@ -85,6 +85,19 @@ Namespace HelpersObnorelPublic
             Return dt
         End Function
 
+        ''' <summary>As GetDataTable, the values being the parameters @p0, @p1, ...</summary>
+        Public Shared Function GetDataTable(ByVal sql As Object, ByVal values As IList) As DataTable
+            Dim dt As New DataTable
+            Using cn As MySqlConnection = Open(), cmd As MySqlCommand = Command(cn, sql.ToString, values), da As New MySqlDataAdapter(cmd)
+                Try
+                    da.Fill(dt)
+                Catch ex As MySqlException
+                    Diagnostics.Trace.TraceError("SQL2: {0} [{1}]", ex.Message, sql)
+                End Try
+            End Using
+            Return dt
+        End Function
+
         ''' <summary>Runs several statements; their results become tables named from tableNames, in order.</summary>
         Public Shared Function GetDataSet(ByVal sql As Object, ByVal tableNames() As String) As DataSet
             Dim ds As New DataSet

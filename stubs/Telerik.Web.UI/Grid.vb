@@ -490,8 +490,9 @@ Public Class GridTableView
         Return h
     End Function
 
+    ' Nothing also for a field the row lacks (a command column that the page fills in ItemDataBound).
     Friend Shared Function ValueOf(row As Object, field As String) As Object
-        If row Is Nothing OrElse String.IsNullOrEmpty(field) Then Return Nothing
+        If row Is Nothing OrElse String.IsNullOrEmpty(field) OrElse TypeDescriptor.GetProperties(row).Find(field, True) Is Nothing Then Return Nothing
         Return DataBinder.GetPropertyValue(row, field)
     End Function
 

@@ -1429,10 +1429,6 @@ Public Class editor_phone_params_schemes_aspx
         ' Registers the shared dependency list built in the first constructor call with this
         ' instance.
         Me.AddWrappedFileDependencies(__fileDependencies)
-        ' Request validation is off for this page's controls. The filter text boxes and hidden
-        ' fields pass posted values on with markup characters unchanged, so anything that writes
-        ' them back out has to encode them.
-        Me.ValidateRequestMode = Global.System.Web.UI.ValidateRequestMode.Disabled
     End Sub
 
     <DebuggerNonUserCode()>

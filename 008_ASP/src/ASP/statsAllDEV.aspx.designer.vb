@@ -3,45 +3,7 @@ Namespace ASP
     Public Class editor_stats_statsalldev_aspx
         Inherits Global.editor_stats_statsAllDEV
 
-        '''<summary>
-        '''div_grid control.
-        '''</summary>
-        Protected WithEvents div_grid As Global.System.Web.UI.HtmlControls.HtmlGenericControl
-
-        '''<summary>
-        '''btn_close control.
-        '''</summary>
-        Protected WithEvents btn_close As Global.System.Web.UI.WebControls.Image
-
-        '''<summary>
-        '''div_close control.
-        '''</summary>
-        Protected WithEvents div_close As Global.System.Web.UI.HtmlControls.HtmlGenericControl
-
-        '''<summary>
-        '''btn_toggleGrid control.
-        '''</summary>
-        Protected WithEvents btn_toggleGrid As Global.System.Web.UI.WebControls.Image
-
-        '''<summary>
-        '''cbox_series_stack control.
-        '''</summary>
-        Protected WithEvents cbox_series_stack As Global.System.Web.UI.WebControls.CheckBox
-
-        '''<summary>
-        '''dd_series_type control.
-        '''</summary>
-        Protected WithEvents dd_series_type As Global.System.Web.UI.WebControls.DropDownList
-
-        '''<summary>
-        '''div_options control.
-        '''</summary>
-        Protected WithEvents div_options As Global.System.Web.UI.HtmlControls.HtmlGenericControl
-
-        '''<summary>
-        '''div_chart control.
-        '''</summary>
-        Protected WithEvents div_chart As Global.System.Web.UI.HtmlControls.HtmlGenericControl
+        ' The controls are the fields of editor_stats_statsAllDEV (its designer file), which the builders below fill.
 
         Private Shared __initialized As Boolean
         Private Shared __fileDependencies As Object
@@ -319,7 +281,6 @@ Namespace ASP
             MyBase.FrameworkInitialize()
             __BuildControlTree(Me)
             Me.AddWrappedFileDependencies(__fileDependencies)
-            Me.ValidateRequestMode = System.Web.UI.ValidateRequestMode.Disabled
         End Sub
 
         <System.Diagnostics.DebuggerNonUserCode()>

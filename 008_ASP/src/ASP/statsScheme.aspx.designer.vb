@@ -122,7 +122,6 @@ Namespace ASP
             MyBase.FrameworkInitialize()
             __BuildControlTree(Me)
             Me.AddWrappedFileDependencies(__fileDependencies)
-            Me.ValidateRequestMode = System.Web.UI.ValidateRequestMode.Disabled
         End Sub
 
         <System.Diagnostics.DebuggerNonUserCode()>

@@ -201,14 +201,11 @@ Public Class editor_system_globaliprestrictions_aspx
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
     Protected Overrides Sub FrameworkInitialize()
-        ' The base initialization runs first. Building the tree before adding the dependencies and
-        ' setting the validation mode keeps the page state complete before any request processing.
+        ' The base initialization runs first. Building the tree before adding the dependencies keeps
+        ' the page state complete before any request processing.
         MyBase.FrameworkInitialize
         Me.__BuildControlTree(Me)
         Me.AddWrappedFileDependencies(ASP.editor_system_globaliprestrictions_aspx.__fileDependencies)
-        ' Request validation is off for this page, so posted values containing markup are not
-        ' rejected before reaching the code-behind.
-        Me.ValidateRequestMode = Global.System.Web.UI.ValidateRequestMode.Disabled
     End Sub
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _

@@ -77,6 +77,7 @@ Namespace HelpersAutoprov.Queries
 
             ' polls: requests, incoming polls (RoboTimeStamp read as UTC), daily and monthly counts
             CreateTable(dbTables.PollRequests, "PollDate" & DATE0, "LICID" & TXT, "SchemeGUID" & GUID_)
+            CreateTable(dbTables.pollReload, KEY, "SchemeGUID" & GUID_, "GroupGUID" & GUID_, "AccountGUID" & GUID_, "pollTimer" & INT0, CREATED)
             CreateTable(dbTables.extern_polls, "SchemeGUID" & GUID_, "LICID" & TXT, "IsLite" & FLAG0, "RoboTimeStamp TIMESTAMP DEFAULT CURRENT_TIMESTAMP")
             CreateTable(dbTables.ninja_poll_counter, KEY, "SchemeGUID" & GUID_, "IsLite" & FLAG0, "PollCount" & INT0, CREATED)
             CreateTable(dbTables.ninja_poll_incoming_month_distinct, "LICID" & TXT, "SchemeGUID" & GUID_, "IsLite" & FLAG0,

@@ -79,5 +79,28 @@ Namespace AutoprovLibs.v2.Structures
             Public Property PollCount As Integer
             Public Property TimeSlice As Double
         End Class
+
+        ''' <summary>A stored calculation PDF as listed: its size, not its data.</summary>
+        Public Class ninja_keys_request_license_calculation_hardcopy
+            Public Property GUID As String
+            Public Property Year As Integer
+            Public Property Month As Integer
+            Public Property DataLength As Integer
+        End Class
+
+        ''' <summary>An entry of the global IP allow-list; ValidUntil 1899-12-31 is no expiry.</summary>
+        Public Class Global_IP_Restrictions
+            Public Property GUID As String = ""
+            Public Property Description As String = ""
+            ''' <summary>The addresses joined with ";".</summary>
+            Public Property IPAddresses As String = ""
+            Public Property ValidUntil As Date = #12/31/1899#
+
+            Public ReadOnly Property IPs As String()
+                Get
+                    Return IPAddresses.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+                End Get
+            End Property
+        End Class
     End Class
 End Namespace

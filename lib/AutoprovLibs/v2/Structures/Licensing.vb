@@ -25,11 +25,15 @@ Namespace AutoprovLibs.v2.Structures
 
         Public Class Customer
             <Xml.Serialization.XmlAttribute("guid")> Public Property CustomerGUID As String
+            <Xml.Serialization.XmlAttribute("description")> Public Property Description As String
             <Xml.Serialization.XmlElement("scheme")> Public Property ExternSchemes As New List(Of ExternScheme)
 
             Public Class ExternScheme
                 <Xml.Serialization.XmlAttribute("guid")> Public Property SchemeGUID As String
                 <Xml.Serialization.XmlAttribute("description")> Public Property Description As String
+                ''' <summary>A name of AutoprovLibs.v2017.Cloud.Enums.LicenseLevelOfProduct, or none.</summary>
+                <Xml.Serialization.XmlAttribute("license_level_of_product")> Public Property LicenseLevelOfProduct As String
+                <Xml.Serialization.XmlAttribute("is_lite")> Public Property IsLite As Boolean
             End Class
         End Class
     End Class
