@@ -25,6 +25,7 @@ mysql -uroot -e "CREATE DATABASE IF NOT EXISTS autoprov;
 
 mkdir -p logs run
 pkill -f "fastcgi-mono-server4.*$PWD/site" || true
+while (exec 3<>/dev/tcp/127.0.0.1/9000) 2>/dev/null; do sleep 1; done
 export PATH="$PWD/stubs:$PATH" MONO_IOMAP=all
 nohup fastcgi-mono-server4 /applications=/:"$PWD/site" /socket=tcp:127.0.0.1:9000 > logs/fastcgi.log 2>&1 &
 for i in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/9000) 2>/dev/null && break; sleep 1; done
