@@ -14,7 +14,7 @@ Partial Public Class Queries2
 
             If removeExisting Then
                 Dim sqlDel As String = String.Format("DELETE FROM {0} WHERE SchemeGUID='{1}' AND FileName='{2}'", dbTable, SqlSafe(schemeGUID), SqlSafe(fileName))
-                sameNamedFileRemoved = SQL2.ExecuteCommand(sqlDel)
+                sameNamedFileRemoved = FileExists(schemeGUID, fileName) AndAlso SQL2.ExecuteCommand(sqlDel)
             End If
 
             Dim theRow As New ArrayList

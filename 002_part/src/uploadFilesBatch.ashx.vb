@@ -20,10 +20,10 @@ Public Class uploadFilesBatch
                     'upload
                     Dim sid As String = context.Request.QueryString("sid")
                     sesvars.UploadedFiles.ForEach(Sub(fileItem As Structures.FileUpload.UploadedFile)
-                                                      Dim isreplaced As Boolean, existed As Boolean = Queries2.Files.FileExists(sid, fileItem.FileName)
+                                                      Dim isreplaced As Boolean
                                                       If Queries2.Files.SaveFile(sid, fileItem.FileName, fileItem.FileSize, fileItem.FileDate, fileItem.FileBytes, True, isreplaced) Then
                                                           uploadFilesBatch.SuccessfulyUploadedFileGUIDs.Add(fileItem.GUID)
-                                                          If isreplaced AndAlso existed Then uploadFilesBatch.ReplacedFiles.Add(fileItem.FileName)
+                                                          If isreplaced Then uploadFilesBatch.ReplacedFiles.Add(fileItem.FileName)
                                                       End If
                                                   End Sub)
 
