@@ -73,21 +73,13 @@ Namespace HelpersObnorelPublic
 
 #Region "Reading"
         Public Shared Function GetDataTable(ByVal sql As Object) As DataTable
-            Dim dt As New DataTable
-            ' A database that can't be reached throws (Global.asax shows its error page); a failing query gives an empty table.
-            Using cn As MySqlConnection = Open(), da As New MySqlDataAdapter(sql.ToString, cn)
-                Try
-                    da.Fill(dt)
-                Catch ex As MySqlException
-                    Diagnostics.Trace.TraceError("SQL2: {0} [{1}]", ex.Message, sql)
-                End Try
-            End Using
-            Return dt
+            Return GetDataTable(sql, New Object() {})
         End Function
 
         ''' <summary>As GetDataTable, the values being the parameters @p0, @p1, ...</summary>
         Public Shared Function GetDataTable(ByVal sql As Object, ByVal values As IList) As DataTable
             Dim dt As New DataTable
+            ' A database that can't be reached throws (Global.asax shows its error page); a failing query gives an empty table.
             Using cn As MySqlConnection = Open(), cmd As MySqlCommand = Command(cn, sql.ToString, values), da As New MySqlDataAdapter(cmd)
                 Try
                     da.Fill(dt)
