@@ -936,6 +936,53 @@ Partial Class editor_licensing_licenseCalculationTER
         DoCalculation()
     End Sub
 
+    ''' <summary>
+    ''' Bills the chosen partner and profile month by month, from the month of its first pricing
+    ''' to the last finished month. A month with a stored statement keeps it. Any other month is
+    ''' calculated from the month before with the tiers of its pricing period, and its calculation
+    ''' and statement are stored. Every month gets its icon.
+    ''' </summary>
+    Private Sub DoCalculation()
+        Dim customerItem As Telerik.Web.UI.RadComboBoxItem = cmb_customers.SelectedItem
+        Dim schemeItem As Telerik.Web.UI.RadComboBoxItem = cmb_schemes.SelectedItem
+        tbl_pdfResults.Rows.Clear()
+        Dim pricing As List(Of AutoprovLibs.v2.Structures.LicensePricing) = Queries2.Licensing.GetLicensePricing(customerItem.Value, schemeItem.Value)
+        If pricing.Count = 0 Then Return
+        Dim licenseKeys As List(Of DBGenerics.LicenseKey) = DBData.GetLicenseKeys(customerItem.Value, schemeItem.Value)
+        Dim hardCopies As List(Of DBGenerics.HardCopy_NODATA) = DBData.GetHardCopies(customerItem.Value, schemeItem.Value)
+
+        Dim calcMonth As New Date(pricing(0).CalculationStart.Year, pricing(0).CalculationStart.Month, 1)
+        Do While calcMonth < New Date(Today.Year, Today.Month, 1)
+            Dim hcGUID As String = String.Empty
+            Dim nextMonth As Date = calcMonth.AddMonths(1)
+            Dim hardCopy As DBGenerics.HardCopy_NODATA = hardCopies.Find(Function(x As DBGenerics.HardCopy_NODATA) Date.Compare(x.CalculationMonth, calcMonth) = 0)
+            If hardCopy Is Nothing Then
+                ' The pricing is sorted by start, then limit: the last period begun by this month.
+                Dim periodStart As Date = pricing.FindLast(Function(x As AutoprovLibs.v2.Structures.LicensePricing) x.CalculationStart < nextMonth).CalculationStart
+                Dim thisMonthPricing As List(Of AutoprovLibs.v2.Structures.LicensePricing) = pricing.FindAll(Function(x As AutoprovLibs.v2.Structures.LicensePricing) x.CalculationStart = periodStart)
+                Dim calculations As List(Of DBGenerics.Calculation) = MonthCalculation(customerItem.Value, schemeItem.Value, calcMonth, thisMonthPricing, licenseKeys)
+                DBSaves.SaveCalculations(customerItem.Value, schemeItem.Value, calculations)
+                Dim hardCopy2 As New DBGenerics.HardCopy_DATA With {
+                    .GUID = HelpersObnorelPublic.Common.NewGUID(32),
+                    .CustomerGUID = customerItem.Value,
+                    .SchemeGUID = schemeItem.Value,
+                    .CalculationMonth = calcMonth,
+                    .PDF = DBSaves.GeneratePDF(calcMonth, calculations, customerItem, schemeItem)
+                }
+                If DBSaves.SaveHardCopy(customerItem.Value, schemeItem.Value, hardCopy2) Then
+                    hcGUID = hardCopy2.GUID
+                End If
+            Else
+                hcGUID = hardCopy.GUID
+            End If
+            If Not String.IsNullOrEmpty(hcGUID) Then
+                Rendering.DrawPDFtIcon(tbl_pdfResults, hcGUID, calcMonth.Year, calcMonth.Month,
+                                       customerItem.Text, schemeItem.Text, False)
+            End If
+            calcMonth = nextMonth
+        Loop
+    End Sub
+
     <Obsolete>
     Private Function CalculateThisMonth(customerGUID As String,
                                         schemeGUID As String,
@@ -1161,7 +1208,7 @@ Partial Class editor_licensing_licenseCalculationTER
                     .InvoiceNumber = clcFromLstMnth.InvoiceNumber,
                     .CustomerNumber = clcFromLstMnth.CustomerNumber,
                     .LicenseKey = clcFromLstMnth.LicenseKey,
-                    .UnitPrice = unitPrice,
+                    .UnitPrice = GetUnitPrice(historyRenewalMonth_1.Quantity, thisMonthPricing),
                     .Quantity = historyRenewalMonth_1.Quantity,
                     .CalculationDays = 30,
                     .CalculationMonth = calcMonth,
@@ -1451,7 +1498,6 @@ Partial Class editor_licensing_licenseCalculationTER
         js.Append(mBreak & "});")
 
         HelpersObnorelPublic.Scripts.RegisterBlockHeader(js.ToString, "js_editor_licensing_licenseCalculation")
-        Web.UI.ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), "js_editor_licensing_licenseCalculation", js.ToString, True)
     End Sub
 
 #End Region

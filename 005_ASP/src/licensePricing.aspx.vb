@@ -10,7 +10,7 @@ Partial Class editor_licensing_licensePricing
     Implements System.Web.SessionState.IRequiresSessionState
 
 #Region "Page Objects & Variables"
-    Protected vars As Structures.SessionVars
+    Protected vars As SessionVars
 
     Private _pageInitialized As Boolean = False
     Private _rAjaxManager As RadAjaxManager
@@ -46,7 +46,7 @@ Partial Class editor_licensing_licensePricing
     Private Sub _initPage()
         If Not _pageInitialized Then
             _pageInitialized = True
-            vars = CType(Session("SessionVariables"), Structures.SessionVars)
+            vars = CType(Session("SessionVariables"), SessionVars)
             If (vars Is Nothing OrElse vars.agent.GUID = "") Then Response.Redirect("../../editor/builder/error.aspx")
             _license = DirectCast(HelpersAutoprov.Application.GetApplicationGlobalVariable("AppVarName_License"), AutoprovLibs.ServerLicense.Lic)
             With vars.agent

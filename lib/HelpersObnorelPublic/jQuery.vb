@@ -9,7 +9,7 @@ Namespace HelpersObnorelPublic
             Dim js As New Text.StringBuilder
             js.AppendFormat("$.ajax({{url:'{0}', type:'GET', cache:false, timeout:{1}, data:{{{2}}},", HttpUtility.JavaScriptStringEncode(url), timeoutSeconds * 1000, data)
             js.AppendFormat(" success:function(data, textStatus, jqXHR){{{0}}},", successJs)
-            js.AppendFormat(" error:function(jqXHR, textStatus, errorThrown){{{0}}},", errorJs)
+            js.AppendFormat(" error:function(xhr, textStatus, errorThrown){{{0}}},", errorJs)
             js.AppendFormat(" complete:function(jqXHR, textStatus){{{0}}}}});", completeJs)
             Return js.ToString
         End Function

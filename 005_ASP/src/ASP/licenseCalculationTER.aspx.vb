@@ -441,7 +441,6 @@ Namespace ASP
             ' Changes to any of the four listed files, including the master page and its code
             ' file, invalidate the cached page.
             AddWrappedFileDependencies(__fileDependencies)
-            ValidateRequestMode = System.Web.UI.ValidateRequestMode.Disabled
         End Sub
 
         <System.Diagnostics.DebuggerNonUserCode()>
