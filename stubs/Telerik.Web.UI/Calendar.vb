@@ -1,11 +1,9 @@
 ' Stand-in for Telerik's RadMonthYearPicker and RadCalendar (Telerik.Web.UI): the picker is a
 ' month input (value yyyy-MM) posted under its UniqueID.
-Imports System.Collections.Specialized
 Imports System.Globalization
 
 Public Class RadMonthYearPicker
     Inherits WebControl
-    Implements IPostBackDataHandler
 
     Public Property Skin As String = "Default"
     Public Property RegisterWithScriptManager As Boolean
@@ -19,15 +17,6 @@ Public Class RadMonthYearPicker
             ViewState("d") = value
         End Set
     End Property
-
-    Public Function LoadPostData(postDataKey As String, postCollection As NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
-        Dim d As Date
-        SelectedDate = If(Date.TryParseExact(postCollection(postDataKey), "yyyy-MM", CultureInfo.InvariantCulture, DateTimeStyles.None, d), d, CType(Nothing, Date?))
-        Return False
-    End Function
-
-    Public Sub RaisePostDataChangedEvent() Implements IPostBackDataHandler.RaisePostDataChangedEvent
-    End Sub
 
     Protected Overrides ReadOnly Property TagKey As HtmlTextWriterTag
         Get

@@ -7,8 +7,6 @@ Public Class RadComboBox
     Inherits WebControl
     Implements IPostBackDataHandler
 
-    Private _oldItem As RadComboBoxItem
-
     Public Event SelectedIndexChanged As EventHandler(Of RadComboBoxSelectedIndexChangedEventArgs)
 
     Public ReadOnly Property Items As New RadComboBoxItemCollection
@@ -45,12 +43,6 @@ Public Class RadComboBox
         End Set
     End Property
 
-    Public ReadOnly Property Text As String
-        Get
-            Return If(SelectedItem Is Nothing, "", SelectedItem.Text)
-        End Get
-    End Property
-
     ' DataBind replaces the items with one per DataSource row (DataTextField, DataValueField).
     Protected Overrides Sub OnDataBinding(e As EventArgs)
         MyBase.OnDataBinding(e)
@@ -85,14 +77,12 @@ Public Class RadComboBox
     Public Function LoadPostData(postDataKey As String, postCollection As NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
         Dim index = Items.FindIndex(Function(x) x.Value = postCollection(postDataKey))
         If index < 0 OrElse index = SelectedIndex Then Return False
-        _oldItem = SelectedItem
         SelectedIndex = index
         Return True
     End Function
 
     Public Sub RaisePostDataChangedEvent() Implements IPostBackDataHandler.RaisePostDataChangedEvent
-        Dim old = If(_oldItem, New RadComboBoxItem)
-        RaiseEvent SelectedIndexChanged(Me, New RadComboBoxSelectedIndexChangedEventArgs(Text, old.Text, SelectedValue, old.Value))
+        RaiseEvent SelectedIndexChanged(Me, New RadComboBoxSelectedIndexChangedEventArgs)
     End Sub
 
     ' The page script reads a combo as Telerik's client object: $find(clientID).get_value().
@@ -139,28 +129,8 @@ End Class
 
 Public Class RadComboBoxItemCollection
     Inherits List(Of RadComboBoxItem)
-
-    Public Function FindItemByValue(value As String) As RadComboBoxItem
-        Return Find(Function(x) x.Value = value)
-    End Function
-
-    Public Function FindItemByText(text As String) As RadComboBoxItem
-        Return Find(Function(x) x.Text = text)
-    End Function
 End Class
 
 Public Class RadComboBoxSelectedIndexChangedEventArgs
     Inherits EventArgs
-
-    Public Sub New(text As String, oldText As String, value As String, oldValue As String)
-        Me.Text = text
-        Me.OldText = oldText
-        Me.Value = value
-        Me.OldValue = oldValue
-    End Sub
-
-    Public ReadOnly Property Text As String
-    Public ReadOnly Property OldText As String
-    Public ReadOnly Property Value As String
-    Public ReadOnly Property OldValue As String
 End Class

@@ -12,12 +12,10 @@ Public MustInherit Class GridColumn
     End Property
 
     Public Property HeaderText As String = ""
-    ' An invisible column keeps its cells, which are not rendered; Display False renders them hidden.
+    ' An invisible column keeps its cells, which are not rendered.
     Public Property Visible As Boolean = True
-    Public Property Display As Boolean = True
     Public ReadOnly Property HeaderStyle As New TableItemStyle
     Public ReadOnly Property ItemStyle As New TableItemStyle
-    Public Property OwnerTableView As GridTableView
 
     Protected Overridable ReadOnly Property DefaultUniqueName As String
         Get
@@ -44,32 +42,18 @@ Public MustInherit Class GridColumn
         Return value Is Nothing OrElse TypeOf value Is DBNull
     End Function
 
-    Friend Shared Function MakeButton(type As GridButtonColumnType, commandName As String, commandArgument As String, text As String, imageUrl As String, confirmText As String) As WebControl
-        Dim b As IButtonControl
-        Select Case type
-            Case GridButtonColumnType.ImageButton
-                b = New ImageButton With {.ImageUrl = imageUrl, .AlternateText = text, .ToolTip = text}
-            Case GridButtonColumnType.PushButton
-                b = New Button With {.Text = text}
-            Case Else
-                b = New LinkButton With {.Text = text}
-        End Select
-        b.CommandName = commandName
-        b.CommandArgument = commandArgument
-        b.CausesValidation = False
-        Dim c = CType(b, WebControl)
-        If confirmText <> "" Then c.Attributes("onclick") = "if(!confirm('" & HttpUtility.JavaScriptStringEncode(confirmText) & "'))return false;"
-        Return c
+    Friend Shared Function MakeButton(commandName As String, text As String, imageUrl As String, confirmText As String) As WebControl
+        Dim b As New ImageButton With {.ImageUrl = imageUrl, .AlternateText = text, .ToolTip = text, .CommandName = commandName, .CausesValidation = False}
+        If confirmText <> "" Then b.Attributes("onclick") = "if(!confirm('" & HttpUtility.JavaScriptStringEncode(confirmText) & "'))return false;"
+        Return b
     End Function
 End Class
 
-' Shows the field's value (DataFormatString, "&nbsp;" when empty); a TextBox in in-place edit mode.
+' Shows the field's value ("&nbsp;" when empty); a TextBox in in-place edit mode.
 Public Class GridBoundColumn
     Inherits GridColumn
 
     Public Property DataField As String = ""
-    Public Property DataFormatString As String = "{0}"
-    Public Property [ReadOnly] As Boolean
 
     Protected Overrides ReadOnly Property DefaultUniqueName As String
         Get
@@ -78,16 +62,16 @@ Public Class GridBoundColumn
     End Property
 
     Friend Overrides Sub InitializeCell(cell As TableCell, item As GridItem)
-        If Editing(item) AndAlso Not [ReadOnly] Then cell.Controls.Add(New TextBox)
+        If Editing(item) Then cell.Controls.Add(New TextBox)
     End Sub
 
     Friend Overrides Sub FillCell(cell As TableCell, item As GridItem, row As Object)
         Dim value = ValueOfRow(row)
+        Dim text = If(IsEmpty(value), "", Convert.ToString(value))
         Dim tb = cell.Controls.OfType(Of TextBox).FirstOrDefault()
         If tb IsNot Nothing Then
-            tb.Text = If(IsEmpty(value), "", Convert.ToString(value))
+            tb.Text = text
         Else
-            Dim text = If(IsEmpty(value), "", String.Format(DataFormatString, value))
             cell.Text = If(text = "", "&nbsp;", text)
         End If
     End Sub
@@ -107,7 +91,6 @@ Public Class GridCheckBoxColumn
     Inherits GridColumn
 
     Public Property DataField As String = ""
-    Public Property [ReadOnly] As Boolean
 
     Protected Overrides ReadOnly Property DefaultUniqueName As String
         Get
@@ -116,7 +99,7 @@ Public Class GridCheckBoxColumn
     End Property
 
     Friend Overrides Sub InitializeCell(cell As TableCell, item As GridItem)
-        cell.Controls.Add(New CheckBox With {.Enabled = Editing(item) AndAlso Not [ReadOnly]})
+        cell.Controls.Add(New CheckBox With {.Enabled = Editing(item)})
     End Sub
 
     Friend Overrides Sub FillCell(cell As TableCell, item As GridItem, row As Object)
@@ -135,7 +118,6 @@ Public Class GridButtonColumn
     Inherits GridColumn
 
     Public Property CommandName As String = ""
-    Public Property CommandArgument As String = ""
     Public Property Text As String = ""
     Public Property ImageUrl As String = ""
     Public Property ButtonType As GridButtonColumnType
@@ -148,7 +130,7 @@ Public Class GridButtonColumn
     End Property
 
     Friend Overrides Sub InitializeCell(cell As TableCell, item As GridItem)
-        If item.ItemIndex >= 0 Then cell.Controls.Add(MakeButton(ButtonType, CommandName, CommandArgument, Text, ImageUrl, ConfirmText))
+        If item.ItemIndex >= 0 Then cell.Controls.Add(MakeButton(CommandName, Text, ImageUrl, ConfirmText))
     End Sub
 End Class
 
@@ -166,7 +148,6 @@ Public Class GridEditCommandColumn
     Public Property CancelText As String = "Cancel"
     Public Property EditImageUrl As String = ""
     Public Property UpdateImageUrl As String = ""
-    Public Property InsertImageUrl As String = ""
     Public Property CancelImageUrl As String = ""
 
     Protected Overrides ReadOnly Property DefaultUniqueName As String
@@ -178,30 +159,14 @@ Public Class GridEditCommandColumn
     Friend Overrides Sub InitializeCell(cell As TableCell, item As GridItem)
         If Editing(item) Then
             If item.ItemIndex < 0 Then
-                cell.Controls.Add(MakeButton(ButtonType, "PerformInsert", "", InsertText, If(InsertImageUrl = "", UpdateImageUrl, InsertImageUrl), ""))
+                cell.Controls.Add(MakeButton("PerformInsert", InsertText, UpdateImageUrl, ""))
             Else
-                cell.Controls.Add(MakeButton(ButtonType, "Update", "", UpdateText, UpdateImageUrl, ""))
+                cell.Controls.Add(MakeButton("Update", UpdateText, UpdateImageUrl, ""))
             End If
             cell.Controls.Add(New LiteralControl(" "))
-            cell.Controls.Add(MakeButton(ButtonType, "Cancel", "", CancelText, CancelImageUrl, ""))
+            cell.Controls.Add(MakeButton("Cancel", CancelText, CancelImageUrl, ""))
         ElseIf item.ItemIndex >= 0 Then
-            cell.Controls.Add(MakeButton(ButtonType, CommandName, "", EditText, EditImageUrl, ""))
+            cell.Controls.Add(MakeButton(CommandName, EditText, EditImageUrl, ""))
         End If
-    End Sub
-End Class
-
-Public Class GridTemplateColumn
-    Inherits GridColumn
-
-    Public Property ItemTemplate As ITemplate
-    Public Property EditItemTemplate As ITemplate
-
-    Friend Overrides Sub InitializeCell(cell As TableCell, item As GridItem)
-        Dim t = If(Editing(item) AndAlso EditItemTemplate IsNot Nothing, EditItemTemplate, ItemTemplate)
-        If t IsNot Nothing Then t.InstantiateIn(cell)
-    End Sub
-
-    Friend Overrides Sub FillCell(cell As TableCell, item As GridItem, row As Object)
-        cell.DataBind()
     End Sub
 End Class

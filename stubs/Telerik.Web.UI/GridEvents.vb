@@ -12,12 +12,10 @@ End Class
 Public Class GridColumnCreatedEventArgs
     Inherits EventArgs
 
-    Public Sub New(column As GridColumn, ownerTableView As GridTableView)
-        Me.Column = column
+    Public Sub New(ownerTableView As GridTableView)
         Me.OwnerTableView = ownerTableView
     End Sub
 
-    Public ReadOnly Property Column As GridColumn
     Public ReadOnly Property OwnerTableView As GridTableView
 End Class
 
@@ -35,13 +33,11 @@ End Class
 Public Class GridCommandEventArgs
     Inherits CommandEventArgs
 
-    Public Sub New(item As GridItem, commandSource As Object, originalArgs As CommandEventArgs)
+    Public Sub New(item As GridItem, originalArgs As CommandEventArgs)
         MyBase.New(originalArgs)
         Me.Item = item
-        Me.CommandSource = commandSource
     End Sub
 
     Public ReadOnly Property Item As GridItem
-    Public ReadOnly Property CommandSource As Object
     Public Property Canceled As Boolean
 End Class

@@ -2,26 +2,14 @@
 ' are found by the UniqueName of their column; commands from the controls in it bubble up to the grid.
 Public Class GridItem
     Inherits TableRow
-    Implements INamingContainer, IDataItemContainer
+    Implements INamingContainer
 
     Private ReadOnly _columns As New List(Of GridColumn)
 
     Public Property ItemIndex As Integer
     Public Property OwnerTableView As GridTableView
-    Public Property DataItem As Object Implements IDataItemContainer.DataItem
+    Public Property DataItem As Object
     Public Property IsInEditMode As Boolean
-
-    Public ReadOnly Property DataItemIndex As Integer Implements IDataItemContainer.DataItemIndex
-        Get
-            Return ItemIndex
-        End Get
-    End Property
-
-    Public ReadOnly Property DisplayIndex As Integer Implements IDataItemContainer.DisplayIndex
-        Get
-            Return ItemIndex
-        End Get
-    End Property
 
     ' The cell of the column with this UniqueName, or Nothing.
     Default Public ReadOnly Property Item(columnUniqueName As String) As TableCell
@@ -67,7 +55,7 @@ Public Class GridItem
 
     Protected Overrides Function OnBubbleEvent(source As Object, args As EventArgs) As Boolean
         If TypeOf args Is GridCommandEventArgs OrElse Not TypeOf args Is CommandEventArgs Then Return False
-        RaiseBubbleEvent(Me, New GridCommandEventArgs(Me, source, CType(args, CommandEventArgs)))
+        RaiseBubbleEvent(Me, New GridCommandEventArgs(Me, CType(args, CommandEventArgs)))
         Return True
     End Function
 
@@ -91,8 +79,6 @@ Public Class GridItem
                 Cells(i).ColumnSpan = span
             ElseIf Not c.Visible Then
                 Continue For
-            ElseIf Not c.Display Then
-                Cells(i).Style("display") = "none"
             End If
             Cells(i).RenderControl(writer)
         Next

@@ -35,13 +35,8 @@ End Class
 Public Class RadWindow
     Inherits WebControl
 
-    Public Property NavigateUrl As String
-    Public Property Title As String
-
     Protected Overrides Sub Render(writer As HtmlTextWriter)
         If ID Is Nothing Then writer.AddAttribute(HtmlTextWriterAttribute.Id, ClientID)
-        If Not String.IsNullOrEmpty(NavigateUrl) Then writer.AddAttribute("data-url", ResolveUrl(NavigateUrl))
-        If Not String.IsNullOrEmpty(Title) Then writer.AddAttribute(HtmlTextWriterAttribute.Title, Title)
         AddAttributesToRender(writer)
         writer.AddStyleAttribute(HtmlTextWriterStyle.Display, "none")
         writer.RenderBeginTag(HtmlTextWriterTag.Div)
