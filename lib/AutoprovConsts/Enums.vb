@@ -36,7 +36,6 @@ Namespace AutoprovConsts
     End Enum
 
     Public Enum RequestType
-        requestLicense = 0
         requestTermination = 1
     End Enum
 End Namespace

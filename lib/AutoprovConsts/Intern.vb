@@ -2,10 +2,6 @@
 Namespace AutoprovConsts.Intern
     Public Enum MessagePosition
         Center = 0
-        TopLeft = 1
-        TopRight = 2
-        BottomLeft = 3
-        BottomRight = 4
     End Enum
 
     Public Enum MessageLevel

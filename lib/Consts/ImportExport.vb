@@ -2,7 +2,6 @@ Namespace Consts
     Public Class ImportExport
         Public Enum ExportType
             WholeDatabase = 0
-            Schemes = 1
         End Enum
     End Class
 End Namespace

@@ -1,7 +1,6 @@
 Namespace HelpersAutoprov
     Public Class enuNinjaTools
         Public Enum TrueFalse
-            [False] = 0
             [True] = 1
         End Enum
     End Class

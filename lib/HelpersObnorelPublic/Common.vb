@@ -65,8 +65,7 @@ Namespace HelpersObnorelPublic
         End Function
 
         Public Shared Function GetRandomString(length As Integer, type As Enums.RamdomType) As String
-            Dim chars As String = "0123456789"
-            If type = Enums.RamdomType.AnyChar Then chars = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789"
+            Dim chars As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789"
             Dim sb As New Text.StringBuilder
             For i As Integer = 1 To length
                 sb.Append(chars(GetRandomNumber(0, chars.Length - 1)))

@@ -5,7 +5,6 @@ Namespace HelpersObnorelPublic
         End Enum
 
         Public Enum RamdomType
-            Numbers = 0
             AnyChar = 1
         End Enum
 

@@ -3,9 +3,6 @@ Namespace HelpersObnorelPublic
     Public Class HTML
         Public Enum LinkTarget
             _blank
-            _self
-            _parent
-            _top
         End Enum
 
         ''' <summary>The HTML the control renders.</summary>

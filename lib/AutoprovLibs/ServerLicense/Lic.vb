@@ -33,13 +33,8 @@ Namespace AutoprovLibs.ServerLicense
         Public Params As New List(Of LicParam)
         Public dalmeTro As New List(Of LicDalmetro)
         Public skipLicenseDateCheck As New List(Of LicSkipLicenseDateCheck)
-        ''' <summary>True when a licence file was found at the path (valid or not).</summary>
-        Public fileFound As Boolean = False
 
         Public Sub New(readLicenseFile As Boolean, checkCpuId As Boolean, licenseFile As String)
-            If readLicenseFile Then
-                fileFound = IO.File.Exists(If(licenseFile > "", licenseFile, LicenseFilePath))
-            End If
         End Sub
     End Class
 
@@ -89,7 +84,6 @@ Namespace AutoprovLibs.ServerLicense
             Master = 1
             Primary = 2
             Fallback = 3
-            App = 4
             App_PHP = 5
         End Enum
         Public Enum Modules

@@ -35,7 +35,6 @@ Namespace AutoprovLibs.v2017
         Public Class Enums
             ''' <summary>The product a licence key was sold as; its name is stored with the polls and the statements.</summary>
             Public Enum LicenseLevelOfProduct
-                NotSet = 0
                 Smartlicensing_SF_NinjaRMM_2023_CiscoHWRegister_Basic = 1
                 Smartlicensing_SF_NinjaRMM_2023_CiscoHWRegister_Trial = 2
             End Enum

@@ -44,7 +44,6 @@ Namespace AutoprovLibs.v2.Structures
         End Class
 
         Public Class Contact
-            Public Property GUID As String
             Public Property ExternGUID As String
             Public Property SchemeGUID As String
             Public Property GroupGUID As String

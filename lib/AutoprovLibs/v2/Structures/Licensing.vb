@@ -4,7 +4,6 @@ Namespace AutoprovLibs.v2.Structures
         Public Property GUID As String
         Public Property CustomerGUID As String
         Public Property SchemeGUID As String
-        Public Property SchemeDesc As String
         Public Property CalculationStart As Date
         Public Property UnitPrice As Double
         Public Property LowerQuantityLimit As Integer

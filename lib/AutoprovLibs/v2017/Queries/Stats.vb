@@ -7,7 +7,7 @@ Namespace AutoprovLibs.v2017.Queries
         Public Shared Function GetLicenseCounters(allSchemes As Boolean, schemeGUIDs As ArrayList) As List(Of Structures.StatsLicensesCounters)
             Dim values As New ArrayList
             Dim sql As New Text.StringBuilder
-            sql.Append("SELECT lic.SchemeGUID, sch.Description AS SchemeDescription, COUNT(*) AS LicensesQty, SUM(lic.LicenseCounter) AS LicensesSum")
+            sql.Append("SELECT sch.Description AS SchemeDescription, COUNT(*) AS LicensesQty, SUM(lic.LicenseCounter) AS LicensesSum")
             sql.AppendFormat(" FROM `{0}` AS lic LEFT JOIN `{1}` AS sch ON sch.GUID = lic.SchemeGUID", HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.keys_licenseCodes), HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.schemes))
             sql.Append(" WHERE lic.Deleted = 0")
             If Not allSchemes Then
