@@ -135,16 +135,8 @@ Namespace HelpersAutoprov.Queries
 
         ''' <summary>Adds an active configurations row when the table has none.</summary>
         Public Shared Sub CheckDefaultConfig()
-            Dim table As String = DB.GetTableName(dbTables.configurations)
-            If HelpersObnorelPublic.SQL2.SELECT_COUNT_FROM_TABLE(table, "") > 0 Then Return
-            Dim fields As New List(Of HelpersObnorelPublic.SQL2.FieldValue)
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("active", 1))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("AprTemplatePath", ""))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("DownloadContentType", ""))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("DownloadFileName", ""))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("UseCryptedParams", 0))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("Deleted", 0))
-            If Not HelpersObnorelPublic.SQL2.SaveRow(table, fields, "GUID", "") Then Throw New Exception("Could not add the default configuration.")
+            If HelpersObnorelPublic.SQL2.SELECT_COUNT_FROM_TABLE(DB.GetTableName(dbTables.configurations), "") > 0 Then Return
+            If Not Queries2.Config.Save("", "", "", "", 0) Then Throw New Exception("Could not add the default configuration.")
         End Sub
 
         ''' <summary>
@@ -152,22 +144,12 @@ Namespace HelpersAutoprov.Queries
         ''' no row.
         ''' </summary>
         Public Shared Sub CheckDefaultAgent()
-            Dim table As String = DB.GetTableName(dbTables.agents)
-            If HelpersObnorelPublic.SQL2.SELECT_COUNT_FROM_TABLE(table, "") > 0 Then Return
+            If HelpersObnorelPublic.SQL2.SELECT_COUNT_FROM_TABLE(DB.GetTableName(dbTables.agents), "") > 0 Then Return
             Dim rights As New List(Of String)
             For Each r As Global.Enums.Rights In System.Enum.GetValues(GetType(Global.Enums.Rights))
                 If r <> Global.Enums.Rights.NotSet Then rights.Add(CInt(r).ToString)
             Next
-            Dim fields As New List(Of HelpersObnorelPublic.SQL2.FieldValue)
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("active", 1))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("isSuperAdmin", 1))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("Rights", String.Join(";", rights)))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("Schemes", ""))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("LoginName", "admin"))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("LoginPsw", "admin"))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("Firstname", "Administrator"))
-            fields.Add(New HelpersObnorelPublic.SQL2.FieldValue("Deleted", 0))
-            If Not HelpersObnorelPublic.SQL2.SaveRow(table, fields, "GUID", "") Then Throw New Exception("Could not add the default agent.")
+            If Not Queries2.Agents.Save("", 1, 1, String.Join(";", rights), True, "", True, "admin", "admin", True, "Administrator", "", "", 0, True) Then Throw New Exception("Could not add the default agent.")
         End Sub
 
     End Class
