@@ -77,8 +77,11 @@ Public Class SchemesTests
     <InlineData("3", "1")>
     Public Sub DuplicateCopiesTheSchemeWithGroupsAndAccountsWhenAsked(method As String, copies As String)
         Dim guid = AddScheme("Original " & method)
+        ' The account of a deleted group stays behind.
         Db.Execute(pSite.Database, String.Format("INSERT INTO ninja_groups (GUID, SchemeGUID) VALUES ('g{1}', '{0}');" &
-                   "INSERT INTO ninja_accounts (GUID, SchemeGUID, GroupGUID) VALUES ('a{1}', '{0}', 'g{1}')", guid, guid.Substring(1)))
+                   "INSERT INTO ninja_accounts (GUID, SchemeGUID, GroupGUID) VALUES ('a{1}', '{0}', 'g{1}');" &
+                   "INSERT INTO ninja_groups (GUID, SchemeGUID, Deleted) VALUES ('d{1}', '{0}', 1);" &
+                   "INSERT INTO ninja_accounts (GUID, SchemeGUID, GroupGUID) VALUES ('e{1}', '{0}', 'd{1}')", guid, guid.Substring(1)))
 
         Dim r = pBrowser.PostBack(PagePath, pBrowser.Get(PagePath & "?alphaIndex=O"), New Dictionary(Of String, String) From {
             {"ctl00$cph_01$hid_ExportSchemeGUID", guid}, {"ctl00$cph_01$rad_DuplicateScheme", method},

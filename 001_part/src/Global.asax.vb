@@ -180,8 +180,8 @@ Public Class [Global]
             errorInfo.AppendFormat("<br><br>Stack trace:<br>{0}", Replace(ctx.Server.HtmlEncode(lastError.StackTrace), Environment.NewLine, "<br>"))
             ctx.Response.Clear()
             ctx.Response.Write(errorInfo)
-            ctx.Response.End()
             ctx.Server.ClearError()
+            ctx.Response.End()
         End If
 
     End Sub

@@ -184,7 +184,7 @@ Partial Public Class Queries2
                 Next
 
                 ' sort items
-                items.Sort(Function(x, y) x.LicenseDay < y.LicenseDay)
+                items.Sort(Function(x, y) x.LicenseDay.CompareTo(y.LicenseDay))
 
                 Return items
 

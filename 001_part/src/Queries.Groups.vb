@@ -39,6 +39,7 @@ Partial Public Class Queries2
                     fv.Add(New SQL2.FieldValue("intUsername", r("intUsername")))
                     fv.Add(New SQL2.FieldValue("intPassword", r("intPassword")))
                     fv.Add(New SQL2.FieldValue("pcInfo", r("pcInfo")))
+                    fv.Add(New SQL2.FieldValue("CostUnit", r("CostUnit")))
                     'append fieldValues to the list of rows
                     fva.Add(fv)
                 Next

@@ -281,7 +281,8 @@ Partial Public Class Queries2
             AND_WhereParam = New System.Text.StringBuilder
             AND_WhereParam.Append("GUID<>'' AND Deleted=0")
 
-            If Not isSuperAdmin And Not agentSchemes Is Nothing AndAlso agentSchemes.Count > 0 Then
+            If Not isSuperAdmin Then
+                If agentSchemes Is Nothing OrElse agentSchemes.Count = 0 Then agentSchemes = New ArrayList From {""}
                 AND_WhereParam.AppendFormat(" AND GUID IN ({0})", HelpersObnorelPublic.Common.ArrayToString(agentSchemes, ",", "'", "'"))
             End If
 

@@ -136,9 +136,8 @@ Partial Public Class Queries2
                         For Each accountRow As DataRow In SELECT_FROM_TABLE(tAccounts, sqlWhere, "").Rows
 
                             ' An account whose GroupGUID is not among the copied non-deleted
-                            ' groups makes IndexOf return -1, and the indexer then throws
-                            ' ArgumentOutOfRangeException after the groups have already been
-                            ' written.
+                            ' groups (IndexOf gives -1) is not copied.
+                            If oldGroupGUIDs.IndexOf(accountRow("GroupGUID")) < 0 Then Continue For
                             Dim newGroupGUID As String = CStr(newGroupGUIDs(oldGroupGUIDs.IndexOf(accountRow("GroupGUID"))))
                             Dim newAccountGUID As String = HelpersObnorelPublic.Common.NewGUID(32)
 

@@ -159,20 +159,19 @@ Partial Public Class Queries2
             Dim where As New StringBuilder
             where.AppendFormat("SchemeGUID='{0}' AND paramsType={1}", Replace(schemeGUID, "'", "''"), CInt(paramsType))
 
-            ' Housekeeping runs only when a scheme has more than one set of this type. It ignores
-            ' the active and Deleted flags.
+            ' Housekeeping runs only when a scheme has more than one set of this type. It keeps
+            ' the active, non-deleted set, whatever its length.
             If SQL2.SELECT_COUNT_FROM_TABLE(tableNameParams, where.ToString) > 1 Then
                 Dim cleanGUIDs As New ArrayList
                 Dim maxLen As Integer = 0
                 Dim dt As DataTable = SQL2.SELECT_FROM_TABLE(tableNameParams, where.ToString)
                 For Each row As DataRow In dt.Rows
-                    ' A row is kept only if its params is longer than every earlier row's. Rows
-                    ' with lengths 10, 5 and 20 keep 10 and 20 and delete 5. Rows with empty
-                    ' params are always deleted, so the outcome depends on the order the rows come
-                    ' back in.
+                    ' Any other row is kept only if its params is longer than every earlier row's.
+                    ' Rows with lengths 10, 5 and 20 keep 10 and 20 and delete 5. Rows with empty
+                    ' params are deleted, so the outcome depends on the order the rows come back in.
                     If row("params") > "" AndAlso CStr(row("params")).Length > maxLen Then
                         maxLen = CStr(row("params")).Length
-                    Else
+                    ElseIf CInt(row("active")) <> 1 OrElse CInt(row("Deleted")) <> 0 Then
                         cleanGUIDs.Add(row("GUID"))
                     End If
                 Next
@@ -196,14 +195,16 @@ Partial Public Class Queries2
             Dim params_encCol As String = String.Empty
             ' params_enc is decrypted only when the table has that column. The matched column
             ' names are kept as they are for the item lookups below.
-            For Each c As DataColumn In r.Table.Columns
-                Dim col As String = c.ColumnName
-                If Common.StringsEqual(col, "params") Then paramCol = col
-                If Common.StringsEqual(col, "params_enc") Then
-                    decrypt = True
-                    params_encCol = col
-                End If
-            Next
+            If r IsNot Nothing Then
+                For Each c As DataColumn In r.Table.Columns
+                    Dim col As String = c.ColumnName
+                    If Common.StringsEqual(col, "params") Then paramCol = col
+                    If Common.StringsEqual(col, "params_enc") Then
+                        decrypt = True
+                        params_encCol = col
+                    End If
+                Next
+            End If
 
             Dim notDecryptedSchemesList As New List(Of String)
             With notDecryptedSchemesList
@@ -471,6 +472,7 @@ Partial Public Class Queries2
                     sql.AppendFormat(" WHERE PollDate>#{0}#", Common.OleDbDate(Now.AddMinutes(-60), True))
                 Case SQL2.dbTypes.MSSQL
                     'Date-time conditional part is not implemented for MSSQL
+                    sql.Append(" WHERE 1=1")
             End Select
 
             If schemeGUID > "" Then sql.AppendFormat(" AND SchemeGUID='{0}'", Replace(schemeGUID, "'", "''"))

@@ -131,8 +131,9 @@ Partial Public Class Queries2
                 Dim sqlSelect As New Text.StringBuilder
                 sqlSelect.AppendFormat("SELECT SUM(PollCount) AS PollCount, ROUND((CEILING(UNIX_TIMESTAMP(CreatedDate)/{0})*{0})) As TimeSlice", interval) 'TimeSlice in Seconds since 1970 
                 sqlSelect.AppendFormat(" FROM {0}", db_ninja_poll_counter)
+                sqlSelect.AppendFormat(" WHERE {0}", whereStr)
                 sqlSelect.Append(" GROUP BY TimeSlice")
-                Dim ds As DataTable = SQL2.GetDataTable(sqlSelect)  'Poll counter grouped by TimeSlices (Interval minutes) with TimeSlice in Seconds since 1970
+                Dim ds As DataTable = SQL2.GetDataTable(sqlSelect)  'Poll counter grouped by TimeSlices (Interval seconds) with TimeSlice in Seconds since 1970
                 Dim temps = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.poll_counter_temp)(ds)
                 Dim results As New List(Of AutoprovLibs.v2.Structures.DB.poll_counter)
 
@@ -144,7 +145,8 @@ Partial Public Class Queries2
                 Next
 
 
-                Dim theDate As Date = dateStart
+                ' The empty slices get a zero row: from the first slice end (seconds since 1970) from dateStart on.
+                Dim theDate As Date = New Date(1970, 1, 1).AddSeconds(Math.Ceiling((dateStart - New Date(1970, 1, 1)).TotalSeconds / interval) * interval)
                 Do Until theDate >= Now
                     Dim idx = results.Find(Function(x) x.TimeSlice = theDate)
                     If idx Is Nothing Then
@@ -152,7 +154,7 @@ Partial Public Class Queries2
                                     .TimeSlice = theDate})
                     End If
 
-                    theDate = theDate.AddMinutes(interval)
+                    theDate = theDate.AddSeconds(interval)
                 Loop
 
                 results = results.OrderBy(Function(x) x.TimeSlice).ToList

@@ -145,6 +145,7 @@ Partial Public Class Queries2
                     DS.Tables.Add(DT)
                     DS.Tables(DS.Tables.Count - 1).TableName = tName
                 Catch
+                    Throw
                 End Try
             Next
 
@@ -164,6 +165,7 @@ Partial Public Class Queries2
             cntRows = 0
             errors = 0
             agentsImported = False
+            schemesImported = False
             Common.SetDbLog("Queries.ImportExport.ImportData()")
 
             Dim DS As System.Data.DataSet = HelpersObnorelPublic.Data.DeserializeDataset(dataBuff, True, "PACKAGE_PASSWORD_PLACEHOLDER")
@@ -233,6 +235,7 @@ Partial Public Class Queries2
                             End If
                         End If
                     Catch ex As Exception
+                        errors += 1
                         HelpersAutoprov.Log.WriteLog("ImportDatabase", String.Format("Table: {0}, Exception: {1}", tableName, ex.Message))
                     End Try
 
@@ -421,7 +424,8 @@ Partial Public Class Queries2
                 fieldValues = fieldValues.Substring(0, fieldValues.LastIndexOf(searchString_2))
 
                 Dim fieldNamesArray() As String = Split(fieldNames, ",")
-                Dim fieldValuesArray() As String = Split(fieldValues, ",")
+                ' Commas inside quoted values do not split.
+                Dim fieldValuesArray() As String = System.Text.RegularExpressions.Regex.Split(fieldValues, ",(?=(?:[^']*'[^']*')*[^']*$)")
 
                 Dim phoneId_Index As Int32 = -1
 

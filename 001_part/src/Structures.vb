@@ -110,7 +110,7 @@ Public Class Structures
  End Class
  Public Class Contacts
   <Xml.Serialization.XmlArray, Xml.Serialization.XmlArrayItem("Group")>
-  Public Property Group As xGroup
+  Public Property Group As xGroup()
   Public Class xGroup
    <Xml.Serialization.XmlAttribute("ID")>
    Public Property ID As String
