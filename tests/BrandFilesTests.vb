@@ -87,6 +87,14 @@ Public Class BrandFilesTests
     End Sub
 
     <Fact>
+    Public Sub ThePageScriptShowsTheUploadedAndReplacedFileNamesAsText()
+        Dim page As String = pBrowser.Get("/editor/phone_params/brandFiles.aspx?sid=" & pSid).Text
+
+        Assert.Contains(".append($('<span/>').text(fileName + ' (' + formatFileSize(data[i].FileSize) + ')'))", page)
+        Assert.Contains("strReplacedFiles += '<br>""<b>' + $('<div/>').text(item).html() + '</b>""';", page)
+    End Sub
+
+    <Fact>
     Public Sub DownloadGivesTheFile()
         AddFile("c.bin")
 

@@ -94,6 +94,34 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
+    Public Sub ADescriptionWithBracesQuotesAndMarkupIsListedAndHandedToTheScriptsAsText()
+        Const description As String = "Brace {x} O'Hara <i>x</i>"
+        Dim guid = AddScheme(description.Replace("'", "''"))
+
+        Dim page = pBrowser.Get(PagePath & "?alphaIndex=B")
+
+        ' The onclick as the browser reads it: a string literal that holds the description as HTML text.
+        Dim onclick As String = Net.WebUtility.HtmlDecode(Regex.Match(page.Text, "onclick=""(showDuplicateScheme\(&#39;" & guid & "[^""]*)""").Groups(1).Value)
+        Dim literal As Match = Regex.Match(onclick, "^showDuplicateScheme\('\w+', '((?:[^'\\<]|\\.)*)'\)$")
+        Assert.True(literal.Success, onclick)
+        Assert.Equal(description, Net.WebUtility.HtmlDecode(Regex.Unescape(literal.Groups(1).Value)))
+    End Sub
+
+    <Fact>
+    Public Sub ClearingTheFilterEmptiesTheSchemeGuidBox()
+        Dim guid = AddScheme("Filtered one")
+        Dim filtered = pBrowser.PostBack(PagePath, pBrowser.Get(PagePath), New Dictionary(Of String, String) From {
+            {"ctl00$cph_01$tbox_FilterSchemeGUID", guid}, {"ctl00$cph_01$btn_FilterSet.x", "1"}, {"ctl00$cph_01$btn_FilterSet.y", "1"}})
+
+        Dim cleared = pBrowser.PostBack(PagePath, filtered, New Dictionary(Of String, String) From {
+            {"ctl00$cph_01$tbox_FilterSchemeGUID", guid}, {"ctl00$cph_01$btn_FilterClear.x", "1"}, {"ctl00$cph_01$btn_FilterClear.y", "1"}})
+
+        Assert.Contains("Filtered one", filtered.Text)
+        Assert.Contains("<input type=""text"" value=""" & guid & """ name=""ctl00$cph_01$tbox_FilterSchemeGUID""", filtered.Text)
+        Assert.Contains("<input type=""text"" name=""ctl00$cph_01$tbox_FilterSchemeGUID""", cleared.Text)
+    End Sub
+
+    <Fact>
     Public Sub DeleteTakesTheSchemeOffTheList()
         Dim guid = AddScheme("Delete me")
 

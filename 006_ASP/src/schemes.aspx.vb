@@ -482,11 +482,12 @@ Partial Class editor_phone_params_schemes
 
     Private Sub ResetFilterValues()
         tbox_FilterDescription.Text = String.Empty
+        tbox_FilterSchemeGUID.Text = String.Empty
         cbox_FilterSkipLicenseDateCheck.Checked = False
         cbox_FilterDeleted.Checked = False
 
         SetSelectedItem(dd_FilterBrandId, CStr(0))
-        SetSelectedItem(dd_FilterAgents, CStr(0))
+        SetSelectedItem(dd_FilterAgents, "")
 
         Dim _isSuperAdmin, _isBrand As Boolean
         Dim _alphaIndex As String
@@ -787,7 +788,8 @@ Partial Class editor_phone_params_schemes
         schemeGUID = CStr(dItem.OwnerTableView.DataKeyValues(dItem.ItemIndex)(_i_GUID))
         _skipLicenseDateCheck = CBool(dItem.OwnerTableView.DataKeyValues(dItem.ItemIndex)(_i_SkipLicenseDateCheck))
 
-        _description = CStr(dItem(_i_Description).Text)
+        ' The description goes into script strings whose text is shown as HTML.
+        _description = HttpUtility.JavaScriptStringEncode(HttpUtility.HtmlEncode(CStr(dItem(_i_Description).Text)))
         v_validUntil = CDate(dItem(_i_validUntil).Text)
         v_maxLicences = CInt(dItem(_i_maxLicences).Text)
 
@@ -811,7 +813,7 @@ Partial Class editor_phone_params_schemes
         dItem(_i_pollTimer).Text = String.Format("{0}""", v_pollTimer)
 
         v_pollIndex = -1
-        [Enum].TryParse(Of AutoprovConsts.Polls)(dItem(_i_pollIndex).Text, v_pollIndex)
+        If Not [Enum].TryParse(Of AutoprovConsts.Polls)(dItem(_i_pollIndex).Text, v_pollIndex) Then v_pollIndex = -1
         If v_pollIndex = -1 Then
             dItem(_i_pollIndex).Text = "&nbsp;"
         Else
@@ -831,7 +833,7 @@ Partial Class editor_phone_params_schemes
             dItem(_i_brandId).Style.Add("color", "mediumseagreen")
         End If
 
-        v_onclick_editForm = String.Format("return showDetails({{0}}, '{0}', '{1}')", schemeGUID, _description)
+        v_onclick_editForm = String.Format("return showDetails({{0}}, '{0}', '{1}')", schemeGUID, _description.Replace("{", "{{").Replace("}", "}}"))
         v_onclick_duplicate = String.Format("showDuplicateScheme('{0}', '{1}')", schemeGUID, _description)
 
         Dim fetchURL As String
