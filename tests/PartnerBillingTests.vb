@@ -46,22 +46,23 @@ Public Class PartnerBillingTests
         Return New Date(Today.Year, Today.Month, 1).AddMonths(-back)
     End Function
 
-    Private Sub Tier(start As Date, limit As Integer, price As Double)
+    Private Sub Tier(start As Date, limit As Integer, price As Double, Optional customer As String = Nothing)
         Sql("INSERT INTO ninja_keys_licensepricing (GUID, CustomerGUID, SchemeGUID, CalculationStart, LowerQuantityLimit, UnitPrice) VALUES ('{0}', '{1}', '{2}', '{3:yyyy-MM-dd}', {4}, {5})",
-            Guid.NewGuid().ToString("N"), pCustomer, Scheme, start, limit, price)
+            Guid.NewGuid().ToString("N"), If(customer, pCustomer), Scheme, start, limit, price)
     End Sub
 
     ''' <summary>A request of the partner: 0 add, 1 terminate, 2 change quantity.</summary>
-    Private Sub Request(type As Integer, key As String, quantity As Integer, day As Date)
+    Private Sub Request(type As Integer, key As String, quantity As Integer, day As Date, Optional customer As String = Nothing)
         Sql("INSERT INTO ninja_keys_request_history (CustomerGUID, SchemeGUID, RequestType, InvoiceNumber, CustomerNumber, LicenseKey, Quantity, CreatedDate) VALUES ('{0}', '{1}', {2}, 'INV-{3}', 'CX-{3}', '{3}', {4}, '{5:yyyy-MM-dd}')",
-            pCustomer, Scheme, type, key, quantity, day)
+            If(customer, pCustomer), Scheme, type, key, quantity, day)
     End Sub
 
     ''' <summary>Chooses the partner, then its profile, and runs the billing.</summary>
-    Private Function Bill() As String
-        Dim page = pBrowser.PostBack(PagePath, pBrowser.Get(PagePath), New Dictionary(Of String, String) From {{"ctl00$cph_01$cmb_customers", pCustomer}})
-        Return pBrowser.PostBack(PagePath, page, New Dictionary(Of String, String) From {
-            {"ctl00$cph_01$cmb_customers", pCustomer}, {"ctl00$cph_01$cmb_schemes", Scheme}, {"ctl00$cph_01$btn_get", "Abrechnung"}}).Text
+    Private Function Bill(Optional browser As Browser = Nothing, Optional customer As String = Nothing) As String
+        browser = If(browser, pBrowser) : customer = If(customer, pCustomer)
+        Dim page = browser.PostBack(PagePath, browser.Get(PagePath), New Dictionary(Of String, String) From {{"ctl00$cph_01$cmb_customers", customer}})
+        Return browser.PostBack(PagePath, page, New Dictionary(Of String, String) From {
+            {"ctl00$cph_01$cmb_customers", customer}, {"ctl00$cph_01$cmb_schemes", Scheme}, {"ctl00$cph_01$btn_get", "Abrechnung"}}).Text
     End Function
 
     ''' <summary>The stored calculation of a month: key quantity x days @ unit price.</summary>
@@ -177,6 +178,29 @@ Public Class PartnerBillingTests
 
         Assert.EndsWith("@3", Rows(Month(2)))
         Assert.Equal("K1 1x30@2", Rows(Month(1)))
+    End Sub
+
+    <Fact>
+    Public Sub TwoPartnersBilledAtTheSameTimeGetStatementsOfTheirOwn()
+        Dim other As String = "q" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        IO.File.WriteAllText(pXml, String.Format("<extern_schemes><customer guid=""{0}"" description=""Partner Nine""><scheme guid=""{2}"" description=""Profile Nine"" /></customer>" &
+                                                 "<customer guid=""{1}"" description=""Partner Ten""><scheme guid=""{2}"" description=""Profile Ten"" /></customer></extern_schemes>", pCustomer, other, Scheme))
+        Sql("INSERT INTO ninja_keys_request_customers (GUID, Company) VALUES ('{0}', 'Partner Ten')", other)
+        Dim otherBrowser As New Browser(pSite)
+        LoginTests.LogIn(otherBrowser, "admin", "admin")
+        For Each customer In {pCustomer, other}
+            Tier(Month(3), 1, 3, customer) : Request(0, "K1", 1, Month(3), customer)
+        Next
+
+        Threading.Tasks.Parallel.Invoke(Sub() Bill(), Sub() Bill(otherBrowser, other))
+
+        For back As Integer = 1 To 3
+            For Each partner In {Tuple.Create(pCustomer, "Partner Nine", "Ten"), Tuple.Create(other, "Partner Ten", "Nine")}
+                Dim text As String = PdfText(Db.Scalar(pSite.Database, String.Format("SELECT PDF FROM ninja_keys_request_license_calculation_hardcopy WHERE CustomerGUID='{0}' AND CalculationMonth='{1:yyyy-MM-dd}'", partner.Item1, Month(back))))
+                Assert.Contains("Partner:" & partner.Item2, text)
+                Assert.DoesNotContain(partner.Item3, text)
+            Next
+        Next
     End Sub
 
     <Fact>

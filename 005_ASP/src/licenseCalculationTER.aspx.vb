@@ -63,8 +63,8 @@ Partial Class editor_licensing_licenseCalculationTER
             Dim sumLicenseKeys As Integer = calculations.FindAll(Function(x As DBGenerics.Calculation) Date.Compare(x.CalculationMonth, calMonth) = 0).Count
             Dim sumLicenses As Integer = calculations.FindAll(Function(x As DBGenerics.Calculation) Date.Compare(x.CalculationMonth, calMonth) = 0).Sum(Function(x As DBGenerics.Calculation) x.Quantity)
 
-            ' The PDF layout is shared static state. Every field used is assigned anew here before
-            ' PrintPDF, so the order of these assignments relative to PrintPDF matters.
+            ' The PDF layout is the request thread's own. Every field used is assigned anew here
+            ' before PrintPDF, so the order of these assignments relative to PrintPDF matters.
             HelpersObnorelPublic.PDF.Layout.CSS.Content = Rendering.WriteCSS
             HelpersObnorelPublic.PDF.Layout.Header.Show = True
             HelpersObnorelPublic.PDF.Layout.Header.ShowOnEveryPage = False

@@ -2,33 +2,33 @@ Imports System.Text.RegularExpressions
 
 Namespace HelpersObnorelPublic
     ''' <summary>
-    ''' HTML and CSS printed to PDF (A4) by headless Chromium (Debian's chromium). The layout is shared
-    ''' state: a caller sets all of it, then calls PrintPDF.
+    ''' HTML and CSS printed to PDF (A4) by headless Chromium (Debian's chromium). The layout is the
+    ''' thread's own, so concurrent requests keep theirs: a caller sets all of it, then calls PrintPDF.
     ''' </summary>
     Public Class PDF
         Public Class Layout
             Public Class CSS
-                Public Shared Content As String = ""
+                <ThreadStatic> Public Shared Content As String
             End Class
 
             Public Class Header
-                Public Shared Show As Boolean
+                <ThreadStatic> Public Shared Show As Boolean
                 ''' <summary>False: on the first page only.</summary>
-                Public Shared ShowOnEveryPage As Boolean
+                <ThreadStatic> Public Shared ShowOnEveryPage As Boolean
                 ''' <summary>The least height of the header, in millimetres.</summary>
-                Public Shared Height As Integer
-                Public Shared Content As String = ""
+                <ThreadStatic> Public Shared Height As Integer
+                <ThreadStatic> Public Shared Content As String
             End Class
 
             ''' <summary>There is no footer content: nothing is printed below the pages' content.</summary>
             Public Class Footer
-                Public Shared Show As Boolean
+                <ThreadStatic> Public Shared Show As Boolean
             End Class
 
             Public Class Content
                 ''' <summary>Adds a blank page to an odd page count, for double-sided printing.</summary>
-                Public Shared AddBlankPageForDuplex As Boolean
-                Public Shared Content As String = ""
+                <ThreadStatic> Public Shared AddBlankPageForDuplex As Boolean
+                <ThreadStatic> Public Shared Content As String
             End Class
         End Class
 
