@@ -99,7 +99,8 @@ Public Class LicenseCalculation2023Tests
 
         Assert.Equal("%PDF stored", r.Text)
         Assert.Equal("application/pdf", r.Header("Content-Type"))
-        Assert.Contains("filename=""calculation_2023_6_Cisco_Basic.pdf""", r.Header("Content-Disposition"))
+        Assert.Contains("filename=""calculation_2023_06_Cisco_Basic.pdf""", r.Header("Content-Disposition"))
+        Assert.Contains("filename=""calculation_2023_06_Cisco_Basic.pdf""", pBrowser.Get("/handlers/licensing/licCalc2023_dlPDF.ashx?guid=stored202306&y=2023&m=6&desc=Cisco/Basic").Header("Content-Disposition"))
     End Sub
 
     <Fact>

@@ -10,12 +10,12 @@ Public Class licCalc2023_dlPDF
 
 
     ''' <summary>
-    ''' Every character listed by Path.GetInvalidFileNameChars becomes "*", so a description such as
-    ''' "A/B" ends up as "A*B".
+    ''' Every character listed by Path.GetInvalidFileNameChars becomes "_", so a description such as
+    ''' "A/B" ends up as "A_B".
     ''' </summary>
     Private Function RemoveInvalidFileNameChars(ByVal fileName As String) As String
         For Each c As Char In System.IO.Path.GetInvalidFileNameChars()
-            fileName = fileName.Replace(c, "*")
+            fileName = fileName.Replace(c, "_")
         Next
         Return fileName
     End Function
@@ -58,7 +58,7 @@ Public Class licCalc2023_dlPDF
         ' separate customer and scheme parts.
         Dim desc As String = request.QueryString("desc")
 
-        Dim fileName As String = RemoveInvalidFileNameChars(String.Format("calculation_{0:0000}_{1:00}_{2}.pdf", yearText, monthText, desc))
+        Dim fileName As String = RemoveInvalidFileNameChars(String.Format("calculation_{0:0000}_{1:00}_{2}.pdf", Val(yearText), Val(monthText), desc))
         ResponseBYTE(pdfData, fileName, ResponseType.Download, Nothing, False, True)
 
     End Sub

@@ -10,12 +10,12 @@ Public Class licenseCalcDownloadPDF
 
 
     ''' <summary>
-    ''' Every character listed by Path.GetInvalidFileNameChars is replaced with "*", so "a/b"
-    ''' becomes "a*b". All other characters pass through unchanged.
+    ''' Every character listed by Path.GetInvalidFileNameChars is replaced with "_", so "a/b"
+    ''' becomes "a_b". All other characters pass through unchanged.
     ''' </summary>
     Private Function RemoveInvalidFileNameChars(ByVal fileName As String) As String
         For Each c As Char In System.IO.Path.GetInvalidFileNameChars()
-            fileName = fileName.Replace(c, "*")
+            fileName = fileName.Replace(c, "_")
         Next
         Return fileName
     End Function
@@ -58,7 +58,7 @@ Public Class licenseCalcDownloadPDF
         Dim customerDesc As String = request.QueryString("cus")
         Dim schemeDesc As String = request.QueryString("sch")
 
-        ' Example: y=5, m=3, cus=A/B, sch=S gives "calculation_5_3_A*B_S.pdf".
+        ' Example: y=5, m=3, cus=A/B, sch=S gives "calculation_5_3_A_B_S.pdf".
         Dim fileName As String = RemoveInvalidFileNameChars(String.Format("calculation_{0}_{1}_{2}_{3}.pdf", yearText, monthText, customerDesc, schemeDesc))
         ResponseBYTE(pdfData, fileName, ResponseType.Download, Nothing, False, True)
 
