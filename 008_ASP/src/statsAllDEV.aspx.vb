@@ -149,7 +149,7 @@ Partial Class editor_stats_statsAllDEV
         ' Grouping by SchemeGUID makes the chart draw one series per scheme key, and group.value
         ' is the key that gets passed to getSchemeDesc.
         sb.AppendLine("    group: { field: 'SchemeGUID' },")
-        sb.AppendLine("    scheme: {")
+        sb.AppendLine("    schema: {")
         sb.AppendLine("        model: {")
         sb.AppendLine("            fields: {")
         sb.AppendLine("                PollsDate: { type: 'date' }")

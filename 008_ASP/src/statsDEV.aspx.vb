@@ -168,7 +168,7 @@ Public Class editor_stats_statsDEV
         _js.Append(_Char & "            }")
         _js.Append(_Char & "        }")
         _js.Append(_Char & "    },")
-        _js.Append(_Char & "    scheme: {")
+        _js.Append(_Char & "    schema: {")
         _js.Append(_Char & "        model: {")
         _js.Append(_Char & "            fields: {")
         _js.Append(_Char & "                PollsDate: { type: 'date' }")

@@ -28,7 +28,7 @@ Public Class editor_stats_statsScheme
         sb.Append(p1 & "var dataSource = new kendo.data.DataSource({")
         sb.Append(p1 & "    transport: {")
         sb.Append(p1 & "    },")
-        sb.Append(p1 & "    scheme: {")
+        sb.Append(p1 & "    schema: {")
         sb.Append(p1 & "        model: {")
         sb.Append(p1 & "            fields: {")
         sb.Append(p1 & "                InvoiceDay: {")
