@@ -128,6 +128,30 @@ Public Class SystemPagesTests
     End Sub
 
     <Fact>
+    Public Sub UsersLoadingTheIpRestrictionsAtOnceGetTheColumnsOfTheirOwnRights()
+        Db.Execute(pSite.Database, "INSERT INTO ninja_agents (GUID, LoginName, LoginPsw, Rights) VALUES ('iponly', 'iponly', 'pw', '121')")
+        Db.Execute(pSite.Database, "INSERT INTO ninja_globaliprestrictions (GUID, Description, IPAddresses) VALUES ('gipr_both', 'Seen by both', '10.5.0.1')")
+        Dim users As New List(Of Tuple(Of Browser, Boolean))
+        For i As Integer = 1 To 4
+            Dim viewer As New Browser(pSite)
+            LoginTests.LogIn(viewer, "iponly", "pw")
+            Dim editor As New Browser(pSite)
+            LoginTests.LogIn(editor, "admin", "admin")
+            users.Add(Tuple.Create(viewer, False))
+            users.Add(Tuple.Create(editor, True))
+        Next
+
+        For round As Integer = 1 To 5
+            Dim pages = users.AsParallel().WithDegreeOfParallelism(users.Count).Select(Function(u) Tuple.Create(u.Item1.Get(IpPage).Text, u.Item2)).ToList()
+
+            For Each p In pages
+                Assert.Contains("<td>Seen by both</td>", p.Item1)
+                Assert.Equal(p.Item2, p.Item1.Contains("alt=""Edit "))
+            Next
+        Next
+    End Sub
+
+    <Fact>
     Public Sub AnAddedAgentIsListedAndLogsIn()
         Assert.Matches("<td>added_agent</td><td>\*+</td><td>New</td>", AddAgent("added_agent", "pw1").Text)
 

@@ -25,19 +25,19 @@ Partial Class editor_system_GlobalIPRestrictions
 #End Region
 
     ''' <summary>
-    ''' Shared members live for the whole application domain, so every request to this page
-    ''' overwrites the same headers and column list.
+    ''' Shared members are the thread's own, so each request to this page sets its own headers
+    ''' and column list, which no other request changes.
     ''' </summary>
     Private Class gGrid
 
         Friend Class ColHeaders
-            Friend Shared Description As String
+            <ThreadStatic> Friend Shared Description As String
 
-            Friend Shared IPAddresses As String
+            <ThreadStatic> Friend Shared IPAddresses As String
 
-            Friend Shared ValidUntil As String
-            Friend Shared CreatedBy As String
-            Friend Shared LastChangeBy As String
+            <ThreadStatic> Friend Shared ValidUntil As String
+            <ThreadStatic> Friend Shared CreatedBy As String
+            <ThreadStatic> Friend Shared LastChangeBy As String
         End Class
 
         ''' <summary>
@@ -66,7 +66,7 @@ Partial Class editor_system_GlobalIPRestrictions
         ''' </summary>
         Friend Const DataMember As String = "SOFTPHONE_ARTICLES_MATCHING"
 
-        Friend Shared Cols As New List(Of HelpersObnorelTelerik.RadGrid.GridColumn)
+        <ThreadStatic> Friend Shared Cols As List(Of HelpersObnorelTelerik.RadGrid.GridColumn)
 
     End Class
 
@@ -103,8 +103,8 @@ Partial Class editor_system_GlobalIPRestrictions
                 pRightShow = HelpersObnorelPublic.PageRights.HasRight(vars.agent, 121)
                 pRightEdit = HelpersObnorelPublic.PageRights.HasRight(vars.agent, 122)
 
-                ' CInt(True) is -1 in VB, so the flags go over as -1 or 0.
-                HelpersObnorelPublic.PageRights.HasPageRights(vars.agent, CInt(pRightShow), CInt(pRightEdit), "You are not allowed to see this page!", Nothing)
+                ' The flags go over as Booleans: as Integers they would be taken for right numbers.
+                HelpersObnorelPublic.PageRights.HasPageRights(vars.agent, pRightShow, pRightEdit, "You are not allowed to see this page!", Nothing)
             End With
 
             ' Labels must load before the grid builds its columns, because the column headers are
@@ -165,9 +165,9 @@ Partial Class editor_system_GlobalIPRestrictions
             .EditFormSettings.UserControlName = "~/editor/system/GlobalIPRestriction.ascx"
         End With
 
-        ' Cols is Shared and this runs on every request, so without the clear the columns would
-        ' pile up.
-        gGrid.Cols.Clear()
+        ' Cols is the thread's own and this runs on every request, so each request builds a new
+        ' list.
+        gGrid.Cols = New List(Of HelpersObnorelTelerik.RadGrid.GridColumn)
         With gGrid.Cols
             .Add(New HelpersObnorelTelerik.RadGrid.GridColumn(gGrid.GetColName(gGrid.ColNames.COMMAND_EDIT), pRightEdit, 1, Telerik.Web.UI.GridButtonColumnType.ImageButton, pt_edit))
             .Add(New HelpersObnorelTelerik.RadGrid.GridColumn(gGrid.GetColName(gGrid.ColNames.Description), True, gGrid.ColHeaders.Description, 0, System.Web.UI.WebControls.HorizontalAlign.NotSet, System.Web.UI.WebControls.HorizontalAlign.NotSet))
