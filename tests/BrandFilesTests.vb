@@ -87,9 +87,13 @@ Public Class BrandFilesTests
     End Sub
 
     <Fact>
-    Public Sub ThePageScriptShowsTheUploadedAndReplacedFileNamesAsText()
+    Public Sub TheFileNamesAreShownAsText()
+        AddFile("<b>x</b>.txt")
+
         Dim page As String = pBrowser.Get("/editor/phone_params/brandFiles.aspx?sid=" & pSid).Text
 
+        Assert.Contains("<td>&lt;b&gt;x&lt;/b&gt;.txt</td>", page)
+        ' The uploads and the replaced files, as the page's script shows them.
         Assert.Contains(".append($('<span/>').text(fileName + ' (' + formatFileSize(data[i].FileSize) + ')'))", page)
         Assert.Contains("strReplacedFiles += '<br>""<b>' + $('<div/>').text(item).html() + '</b>""';", page)
     End Sub

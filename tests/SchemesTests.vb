@@ -100,6 +100,7 @@ Public Class SchemesTests
 
         Dim page = pBrowser.Get(PagePath & "?alphaIndex=B")
 
+        Assert.Contains("<td>" & Net.WebUtility.HtmlEncode(description) & "</td>", page.Text)
         ' The onclick as the browser reads it: a string literal that holds the description as HTML text.
         Dim onclick As String = Net.WebUtility.HtmlDecode(Regex.Match(page.Text, "onclick=""(showDuplicateScheme\(&#39;" & guid & "[^""]*)""").Groups(1).Value)
         Dim literal As Match = Regex.Match(onclick, "^showDuplicateScheme\('\w+', '((?:[^'\\<]|\\.)*)'\)$")

@@ -415,6 +415,7 @@ Public Class editor_phone_params_brandFiles
             Dim fileDate As Date = dataItem(_i_FileDate).Text
             Dim created As Date = dataItem(_i_CreatedDate).Text
 
+            dataItem(_i_FileName).Text = HttpUtility.HtmlEncode(dataItem(_i_FileName).Text)
             dataItem(_i_FileSize).Text = HelpersObnorelPublic.Common.GetFileSize(fileSize, True)
             dataItem(_i_FileDate).Text = Formatting.FormatDate(fileDate, , True, True, False, True)
             dataItem(_i_CreatedDate).Text = Formatting.FormatDate(created, , True, True, False, True)

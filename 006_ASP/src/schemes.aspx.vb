@@ -788,8 +788,9 @@ Partial Class editor_phone_params_schemes
         schemeGUID = CStr(dItem.OwnerTableView.DataKeyValues(dItem.ItemIndex)(_i_GUID))
         _skipLicenseDateCheck = CBool(dItem.OwnerTableView.DataKeyValues(dItem.ItemIndex)(_i_SkipLicenseDateCheck))
 
-        ' The description goes into script strings whose text is shown as HTML.
-        _description = HttpUtility.JavaScriptStringEncode(HttpUtility.HtmlEncode(CStr(dItem(_i_Description).Text)))
+        ' The cell and the scripts that show the description as HTML get it as text.
+        dItem(_i_Description).Text = HttpUtility.HtmlEncode(HttpUtility.HtmlDecode(dItem(_i_Description).Text))
+        _description = HttpUtility.JavaScriptStringEncode(CStr(dItem(_i_Description).Text))
         v_validUntil = CDate(dItem(_i_validUntil).Text)
         v_maxLicences = CInt(dItem(_i_maxLicences).Text)
 
