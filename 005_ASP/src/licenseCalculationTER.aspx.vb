@@ -417,7 +417,7 @@ Partial Class editor_licensing_licenseCalculationTER
             ' The link points back to this page. Page_Init reads pdf and lite to find the PDF, and
             ' the other parameters only to build the download file name.
             hlLink.NavigateUrl = String.Format("?pdf={0}&y={1}&m={2}&cus={3}&sch={4}&lite={5}",
-                                               hardcopyGUID, year, month, customerDesc, schemeDesc, If(renderForLite, 1, 0))
+                                               hardcopyGUID, year, month, Uri.EscapeDataString(Replace(customerDesc, " ", "_")), Uri.EscapeDataString(Replace(schemeDesc, " ", "_")), If(renderForLite, 1, 0))
             ' The whole URL has its spaces turned into underscores, so the descriptions reach the
             ' file name already underscored.
             hlLink.NavigateUrl = Replace(hlLink.NavigateUrl, " ", "_")
@@ -1165,7 +1165,7 @@ Partial Class editor_licensing_licenseCalculationTER
                                                                                                                   x.SchemeGUID = schemeGUID And
                                                                                                                   x.LicenseKey = clcFromLstMnth.LicenseKey And
                                                                                                                   x.RequestType = HelpersAutoprov.Enums.ServiceRequestType.TerminateLicense)
-            Dim historyRenewalMonth_1 As DBGenerics.History = historyMonth_1.Find(Function(x As DBGenerics.History) x.CustomerGUID = customerGUID And
+            Dim historyRenewalMonth_1 As DBGenerics.History = historyMonth_1.FindLast(Function(x As DBGenerics.History) x.CustomerGUID = customerGUID And
                                                                                                                   x.SchemeGUID = schemeGUID And
                                                                                                                   x.LicenseKey = clcFromLstMnth.LicenseKey And
                                                                                                                   x.RequestType = HelpersAutoprov.Enums.ServiceRequestType.ChangeQuantity)
@@ -1186,9 +1186,9 @@ Partial Class editor_licensing_licenseCalculationTER
             Dim unitPrice As Double = GetUnitPrice(clcFromLstMnth.Quantity, thisMonthPricing)
             ' Decision order per carried-over row. A termination two months back drops the row. A
             ' termination last month still bills the full month. A quantity change last month
-            ' bills the new quantity from that request. Otherwise the row repeats unchanged. The
-            ' termination checks come first, so a key that was both terminated and changed is
-            ' handled as terminated.
+            ' bills the new quantity from the last such request. Otherwise the row repeats
+            ' unchanged. The termination checks come first, so a key that was both terminated and
+            ' changed is handled as terminated.
             If historyTerminateMonth_2 IsNot Nothing Then
             ElseIf historyTerminateMonth_1 IsNot Nothing Then
                 rtrnValue.Add(New DBGenerics.Calculation With {
