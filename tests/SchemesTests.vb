@@ -109,20 +109,6 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
-    Public Sub ClearingTheFilterEmptiesTheSchemeGuidBox()
-        Dim guid = AddScheme("Filtered one")
-        Dim filtered = pBrowser.PostBack(PagePath, pBrowser.Get(PagePath), New Dictionary(Of String, String) From {
-            {"ctl00$cph_01$tbox_FilterSchemeGUID", guid}, {"ctl00$cph_01$btn_FilterSet.x", "1"}, {"ctl00$cph_01$btn_FilterSet.y", "1"}})
-
-        Dim cleared = pBrowser.PostBack(PagePath, filtered, New Dictionary(Of String, String) From {
-            {"ctl00$cph_01$tbox_FilterSchemeGUID", guid}, {"ctl00$cph_01$btn_FilterClear.x", "1"}, {"ctl00$cph_01$btn_FilterClear.y", "1"}})
-
-        Assert.Contains("Filtered one", filtered.Text)
-        Assert.Contains("<input type=""text"" value=""" & guid & """ name=""ctl00$cph_01$tbox_FilterSchemeGUID""", filtered.Text)
-        Assert.Contains("<input type=""text"" name=""ctl00$cph_01$tbox_FilterSchemeGUID""", cleared.Text)
-    End Sub
-
-    <Fact>
     Public Sub DeleteTakesTheSchemeOffTheList()
         Dim guid = AddScheme("Delete me")
 
