@@ -46,7 +46,7 @@ Public Class SessionVars
     Public Property UploadedFiles As List(Of Structures.FileUpload.UploadedFile) = New List(Of Structures.FileUpload.UploadedFile)
 
     ' System Vars
-    Dim pSys_recordsetCountSchemes As Integer = CInt(DEFAULT_COUNT_SCHEMES)
+    Dim pSys_recordsetCountSchemes As Integer = DEFAULT_COUNT_SCHEMES
     Dim pSys_recordsetCountGroups As Integer = DEFAULT_COUNT_GROUPS
     Dim pSys_recordsetCountAccounts As Integer = DEFAULT_COUNT_ACCOUNTS
     Dim pSys_recordsetCountAgents As Integer = DEFAULT_COUNT_AGENTS
@@ -77,7 +77,7 @@ Public Class SessionVars
     ''' </summary>
     Public Property sys_recordsetCountSchemes As Integer
         Get
-            Return CInt(IIf(pSys_recordsetCountSchemes = 0, 20, pSys_recordsetCountSchemes))
+            Return CInt(IIf(pSys_recordsetCountSchemes = 0, DEFAULT_COUNT_SCHEMES, pSys_recordsetCountSchemes))
         End Get
         Set(value As Integer)
             pSys_recordsetCountSchemes = value
@@ -85,7 +85,7 @@ Public Class SessionVars
     End Property
     Public Property sys_recordsetCountGroups As Integer
         Get
-            Return CInt(IIf(pSys_recordsetCountGroups = 0, 20, pSys_recordsetCountGroups))
+            Return CInt(IIf(pSys_recordsetCountGroups = 0, DEFAULT_COUNT_GROUPS, pSys_recordsetCountGroups))
         End Get
         Set(value As Integer)
             pSys_recordsetCountGroups = value
@@ -93,7 +93,7 @@ Public Class SessionVars
     End Property
     Public Property sys_recordsetCountAccounts As Integer
         Get
-            Return CInt(IIf(pSys_recordsetCountAccounts = 0, 20, pSys_recordsetCountAccounts))
+            Return CInt(IIf(pSys_recordsetCountAccounts = 0, DEFAULT_COUNT_ACCOUNTS, pSys_recordsetCountAccounts))
         End Get
         Set(value As Integer)
             pSys_recordsetCountAccounts = value
@@ -101,7 +101,7 @@ Public Class SessionVars
     End Property
     Public Property sys_recordsetCountAgents As Integer
         Get
-            Return CInt(IIf(pSys_recordsetCountAgents = 0, 20, pSys_recordsetCountAgents))
+            Return CInt(IIf(pSys_recordsetCountAgents = 0, DEFAULT_COUNT_AGENTS, pSys_recordsetCountAgents))
         End Get
         Set(value As Integer)
             pSys_recordsetCountAgents = value
@@ -109,7 +109,7 @@ Public Class SessionVars
     End Property
     Public Property sys_recordsetCountLogs As Integer
         Get
-            Return CInt(IIf(pSys_recordsetCountLogs = 0, 20, pSys_recordsetCountLogs))
+            Return CInt(IIf(pSys_recordsetCountLogs = 0, DEFAULT_COUNT_LOGS, pSys_recordsetCountLogs))
         End Get
         Set(value As Integer)
             pSys_recordsetCountLogs = value
@@ -117,7 +117,7 @@ Public Class SessionVars
     End Property
     Public Property sys_recordsetCountAllLogs As Integer
         Get
-            Return CInt(IIf(pSys_recordsetCountAllLogs = 0, 20, pSys_recordsetCountAllLogs))
+            Return CInt(IIf(pSys_recordsetCountAllLogs = 0, DEFAULT_COUNT_ALL_LOGS, pSys_recordsetCountAllLogs))
         End Get
         Set(value As Integer)
             pSys_recordsetCountAllLogs = value

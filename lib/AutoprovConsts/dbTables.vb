@@ -50,8 +50,8 @@ Namespace AutoprovConsts
         sync_phoneIds_deletes
         pollReload
 
-        ' Scheme rows: Queries2.3 (tSchemes), 006 schemes.aspx (tblScheme), Licensing.vb joins
-        ' (extern_schemes: GUID, Description, IsBrand) and Queries2_2 GetActivePollsCounts
+        ' Scheme rows: Queries2.SchemesGroups.vb (tSchemes), schemes.aspx (tblScheme), Queries2.Licensing.vb joins
+        ' (extern_schemes: GUID, Description, IsBrand) and Queries2.ContactsPolling.vb GetActivePollsCounts
         ' (alvatorLicences: GUID, pollTimer, Active, Deleted, ValidUntil, GUID matched to the
         ' polls' SchemeGUID) all read columns of the scheme table.
         tSchemes = schemes

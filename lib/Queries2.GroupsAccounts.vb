@@ -17,7 +17,7 @@ Partial Public Class Queries2
                                     ro("priorPoll"), ro("pollIndex"), ro("params"), ro("deleted"), True)
 
                 '#Duplicate Accounts from Old Scheme Groups
-                Dim theTable As String = String.Format(DB.GetTableName(AutoprovConsts.dbTables.Accounts))
+                Dim theTable As String = DB.GetTableName(AutoprovConsts.dbTables.Accounts)
                 Dim whereClause As String = String.Format("GroupGUID='{0}' AND Deleted=0", groupGUID)
                 Dim oldAccountGUIDs As New ArrayList, newAccountGUIDs As New ArrayList, _
                     newGUID As String

@@ -102,8 +102,8 @@ Partial Public Class Queries2
                 ' Accounts are copied only inside this block, so duplicateAccounts has no effect
                 ' unless duplicateGroups is True.
                 If duplicateGroups Then
-                    Dim tGroups As String = String.Format(DB.GetTableName(dbTables.tGroups))
-                    Dim tAccounts As String = String.Format(DB.GetTableName(dbTables.tAccounts))
+                    Dim tGroups As String = DB.GetTableName(dbTables.tGroups)
+                    Dim tAccounts As String = DB.GetTableName(dbTables.tAccounts)
                     ' Only non-deleted groups and accounts are copied. Single quotes are doubled
                     ' so the GUID stays inside the SQL string literal.
                     Dim sqlWhere As String = String.Format("SchemeGUID='{0}' AND Deleted=0", Replace(schemeGUID, "'", "''"))

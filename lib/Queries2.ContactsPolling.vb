@@ -79,9 +79,7 @@ Partial Public Class Queries2
 
             Dim newlist = list_sysgroups.Concat(list_usergroups).ToList
 
-            Dim ret = HelpersObnorelPublic.Data.ListToDataTable(newlist, "")
-
-            Return ret
+            Return HelpersObnorelPublic.Data.ListToDataTable(newlist, "")
         End Function
 
         Public Shared Function GetProxies(schemeGUID As String) As DataTable
@@ -183,8 +181,7 @@ Partial Public Class Queries2
         Public Shared Function GetContact(contactGUID As String) As DataRow
             Dim dbTable = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.contacts)
 
-            Dim dr = HelpersObnorelPublic.SQL2.SELECT_ROW_FROM_TABLE(dbTable, contactGUID, "GUID", "")
-            Return dr
+            Return HelpersObnorelPublic.SQL2.SELECT_ROW_FROM_TABLE(dbTable, contactGUID, "GUID", "")
         End Function
 
         ''' <summary>
@@ -273,7 +270,7 @@ Partial Public Class Queries2
         ''' </summary>
         Public Shared Function ImportContacts(contacts As Generic.List(Of AutoprovLibs.v2.Structures.DB.Contact)) As Boolean
 
-            Dim cnt As Generic.List(Of List(Of HelpersObnorelPublic.SQL2.FieldValue)) = New Generic.List(Of List(Of HelpersObnorelPublic.SQL2.FieldValue))
+            Dim frags As Generic.List(Of List(Of HelpersObnorelPublic.SQL2.FieldValue)) = New Generic.List(Of List(Of HelpersObnorelPublic.SQL2.FieldValue))
 
             For Each contact As AutoprovLibs.v2.Structures.DB.Contact In contacts
                 Dim Frag As New List(Of HelpersObnorelPublic.SQL2.FieldValue)
@@ -300,10 +297,10 @@ Partial Public Class Queries2
                 Frag.Add(New HelpersObnorelPublic.SQL2.FieldValue("AccountSlot", contact.AccountSlot))
                 Frag.Add(New HelpersObnorelPublic.SQL2.FieldValue("IsPresenceRelevant", contact.IsPresenceRelevant))
                 Frag.Add(New HelpersObnorelPublic.SQL2.FieldValue("Remark", contact.Remark))
-                cnt.Add(Frag)
+                frags.Add(Frag)
             Next
 
-            Return HelpersObnorelPublic.SQL2.SaveMultiRows(db_contacts, cnt, "GUID", GetType(String), True, 0)
+            Return HelpersObnorelPublic.SQL2.SaveMultiRows(db_contacts, frags, "GUID", GetType(String), True, 0)
 
         End Function
 
@@ -384,9 +381,7 @@ Partial Public Class Queries2
 
             qExists.Append(" GROUP BY SchemeGUID")
 
-            Dim dt2 = HelpersObnorelPublic.SQL2.GetDataTable(qExists)
-
-            Return dt2
+            Return HelpersObnorelPublic.SQL2.GetDataTable(qExists)
         End Function
 
         ''' <summary>
@@ -395,9 +390,7 @@ Partial Public Class Queries2
         Public Shared Function GetPollCounters() As DataTable
             Dim fields As String = "SchemeGUID, PollCount, CreatedDate"
             Dim where As String = ""
-            Dim dt = HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(pDB_pollCounter, fields, "CreatedDate", HelpersObnorelPublic.SQL2.OrderBY.DESC, where, 0)
-
-            Return dt
+            Return HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(pDB_pollCounter, fields, "CreatedDate", HelpersObnorelPublic.SQL2.OrderBY.DESC, where, 0)
         End Function
 
     End Class

@@ -24,8 +24,7 @@ Partial Public Class Queries2
 
             ' The row is keyed by the GUID column set to MessageEditorGUID. The key is not part of
             ' values.
-            Dim ret As Boolean = HelpersObnorelPublic.SQL2.SaveRow(GetTableName(dbTables.PollMessageEditor), values, "GUID", MessageEditorGUID)
-            Return ret
+            Return HelpersObnorelPublic.SQL2.SaveRow(GetTableName(dbTables.PollMessageEditor), values, "GUID", MessageEditorGUID)
         End Function
 
         ''' <summary>
@@ -86,8 +85,7 @@ Partial Public Class Queries2
             ' that column.
             If saveDeleted Then values.Add(New HelpersObnorelPublic.SQL2.FieldValue("Deleted", deleted))
 
-            Dim ret As Boolean = HelpersObnorelPublic.SQL2.SaveRow(GetTableName(dbTables.Params), values, "GUID", paramsGUID)
-            Return ret
+            Return HelpersObnorelPublic.SQL2.SaveRow(GetTableName(dbTables.Params), values, "GUID", paramsGUID)
         End Function
 
         Public Shared Function getParams_DT(ByVal schemeGUID As String, paramsType As ParamsTypes, ByVal deletedParams As Boolean) As DataTable
@@ -297,8 +295,7 @@ Partial Public Class Queries2
             ' Same rule as in Params.Save: Deleted is written only when saveDeleted is True.
             If saveDeleted Then values.Add(New HelpersObnorelPublic.SQL2.FieldValue("Deleted", deleted))
 
-            Dim ret As Boolean = HelpersObnorelPublic.SQL2.SaveRow(tableName, values, "GUID", messageGUID)
-            Return ret
+            Return HelpersObnorelPublic.SQL2.SaveRow(tableName, values, "GUID", messageGUID)
         End Function
 
         ''' <summary>
@@ -401,14 +398,12 @@ Partial Public Class Queries2
             values.Add(New HelpersObnorelPublic.SQL2.FieldValue("height", height))
             values.Add(New HelpersObnorelPublic.SQL2.FieldValue("positioning", positioning))
 
-            Dim ret As Boolean = HelpersObnorelPublic.SQL2.SaveRow(tableName, values, "GUID", formGUID)
-            Return ret
+            Return HelpersObnorelPublic.SQL2.SaveRow(tableName, values, "GUID", formGUID)
         End Function
 
         Public Shared Function getForms(ByVal formType As FormType) As DataTable
             Dim where As String = String.Format("Deleted=0 AND FormType={0}", CInt(formType))
-            Dim dt As DataTable = SQL2.SELECT_FROM_TABLE(tableName, where)
-            Return dt
+            Return SQL2.SELECT_FROM_TABLE(tableName, where)
         End Function
     End Class
 
@@ -504,22 +499,19 @@ Partial Public Class Queries2
                 columns = columns & ", FileBytes"
             End If
             Dim where As String = String.Format("SchemeGUID='{0}'", Replace(schemeGUID, "'", "''"))
-            Dim dtContent As DataTable = SQL2.SELECT_FROM_TABLE(dbTable, columns, "FileName", SQL2.OrderBY.ASC, where)
-            Return dtContent
+            Return SQL2.SELECT_FROM_TABLE(dbTable, columns, "FileName", SQL2.OrderBY.ASC, where)
         End Function
 
         Public Shared Function GetFile(ByVal fileGUID As String) As DataRow
             Dim dbTable As String = DB.GetTableName(dbTables.Files)
-            Dim r As DataRow = SQL2.SELECT_ROW_FROM_TABLE(dbTable, fileGUID)
-            Return r
+            Return SQL2.SELECT_ROW_FROM_TABLE(dbTable, fileGUID)
         End Function
 
         Public Shared Function FileExists(ByVal schemeGUID As String, ByVal fileName As String) As Boolean
             Dim where As String = String.Format("SchemeGUID='{0}' AND FileName='{1}'", Replace(schemeGUID, "'", "''"), Replace(fileName, "'", "''"))
             ' Names are compared within one scheme only, so the same file name may exist under
             ' other schemes.
-            Dim b As Boolean = SQL2.SELECT_COUNT_FROM_TABLE(dbTable, where) > 0
-            Return b
+            Return SQL2.SELECT_COUNT_FROM_TABLE(dbTable, where) > 0
         End Function
 
     End Class

@@ -50,41 +50,39 @@ Partial Public Class Queries2
         Shared Function GetSettingValue(settingType As AutoprovConsts.Intern.SettingType) As String
             Dim settingValue As String
 
-            Dim dbInstalls As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.extern_settings)
+            Dim dbSettings As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.extern_settings)
 
             Dim where As String = String.Format("SettingType={0}", CInt(settingType))
-            settingValue = SQL2.SELECT_SCALAR_FROM_TABLE(dbInstalls, "settingValue", where, GetType(String))
+            settingValue = SQL2.SELECT_SCALAR_FROM_TABLE(dbSettings, "settingValue", where, GetType(String))
 
             Return settingValue
         End Function
 
         Shared Function GetSettingData(settingType As AutoprovConsts.Intern.SettingType) As Byte()
-            Dim dbInstalls As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.extern_settings)
+            Dim dbSettings As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.extern_settings)
 
             Dim where As String = String.Format("SettingType={0}", CInt(settingType))
-            Dim settingData() As Byte = CType(SQL2.SELECT_SCALAR_FROM_TABLE(dbInstalls, "settingData", where, GetType(Byte())), Byte())
-
-            Return settingData
+            Return CType(SQL2.SELECT_SCALAR_FROM_TABLE(dbSettings, "settingData", where, GetType(Byte())), Byte())
         End Function
     End Class
 
     Public Class Stats
         Public Class Polling
             Shared Function GetPollStats(schemeGUID As String, periodHours As Integer, interval As Integer) As List(Of AutoprovLibs.v2.Structures.DB.poll_counter)
-                Dim db_ninja_poll_counter As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.extern_polls)
+                Dim db_extern_polls As String = HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.extern_polls)
 
                 Dim sql As New Text.StringBuilder
                 sql.Append("SELECT")
                 sql.AppendFormat(" CEILING(UNIX_TIMESTAMP(CONVERT_TZ(RoboTimeStamp, '+00:00', @@global.time_zone))/{0})*{0} As TimeSlice,", interval) 'TimeSlice in Seconds since 1970 
                 sql.Append(" COUNT(DISTINCT(LICID)) AS PollCount")
-                sql.AppendFormat(" FROM {0}", db_ninja_poll_counter)
+                sql.AppendFormat(" FROM {0}", db_extern_polls)
                 sql.AppendFormat(" WHERE SchemeGUID='{0}'", SqlSafe(schemeGUID))
                 sql.AppendFormat(" AND RoboTimeStamp>= DATE_SUB(NOW(), INTERVAL {0} HOUR)", periodHours)
                 sql.Append(" GROUP BY TimeSlice")
                 sql.Append(" ORDER BY TimeSlice ASC")
 
-                Dim ds As DataTable = SQL2.GetDataTable(sql)  'Poll counter grouped by TimeSlices (Interval seconds) with TimeSlice in Seconds since 1970
-                Dim temps = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.poll_counter_temp)(ds)
+                Dim dt As DataTable = SQL2.GetDataTable(sql)  'Poll counter grouped by TimeSlices (Interval seconds) with TimeSlice in Seconds since 1970
+                Dim temps = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.poll_counter_temp)(dt)
                 Dim results As New List(Of AutoprovLibs.v2.Structures.DB.poll_counter)
 
                 Dim rowtemp As AutoprovLibs.v2.Structures.DB.poll_counter_temp
@@ -98,8 +96,8 @@ Partial Public Class Queries2
                 Dim minDate As Date = New Date(1970, 1, 1).AddSeconds(Math.Ceiling((Now.AddHours(-periodHours) - New Date(1970, 1, 1)).TotalSeconds / interval) * interval)
                 Dim theDate As Date = minDate
                 Do Until theDate >= Now
-                    Dim idx = results.Find(Function(x) x.TimeSlice = theDate)
-                    If idx Is Nothing Then
+                    Dim existing = results.Find(Function(x) x.TimeSlice = theDate)
+                    If existing Is Nothing Then
                         results.Add(New AutoprovLibs.v2.Structures.DB.poll_counter With {
                                     .TimeSlice = theDate})
                     End If
@@ -133,8 +131,8 @@ Partial Public Class Queries2
                 sqlSelect.AppendFormat(" FROM {0}", db_ninja_poll_counter)
                 sqlSelect.AppendFormat(" WHERE {0}", whereStr)
                 sqlSelect.Append(" GROUP BY TimeSlice")
-                Dim ds As DataTable = SQL2.GetDataTable(sqlSelect)  'Poll counter grouped by TimeSlices (Interval seconds) with TimeSlice in Seconds since 1970
-                Dim temps = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.poll_counter_temp)(ds)
+                Dim dt As DataTable = SQL2.GetDataTable(sqlSelect)  'Poll counter grouped by TimeSlices (Interval seconds) with TimeSlice in Seconds since 1970
+                Dim temps = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.poll_counter_temp)(dt)
                 Dim results As New List(Of AutoprovLibs.v2.Structures.DB.poll_counter)
 
                 Dim rowtemp As AutoprovLibs.v2.Structures.DB.poll_counter_temp
@@ -148,8 +146,8 @@ Partial Public Class Queries2
                 ' The empty slices get a zero row: from the first slice end (seconds since 1970) from dateStart on.
                 Dim theDate As Date = New Date(1970, 1, 1).AddSeconds(Math.Ceiling((dateStart - New Date(1970, 1, 1)).TotalSeconds / interval) * interval)
                 Do Until theDate >= Now
-                    Dim idx = results.Find(Function(x) x.TimeSlice = theDate)
-                    If idx Is Nothing Then
+                    Dim existing = results.Find(Function(x) x.TimeSlice = theDate)
+                    If existing Is Nothing Then
                         results.Add(New AutoprovLibs.v2.Structures.DB.poll_counter With {
                                     .TimeSlice = theDate})
                     End If
@@ -225,10 +223,10 @@ Partial Public Class Queries2
             Dim fields As String
 
             fields = "lic.*, DATE('1899,12,31') AS DateOfTermination"
-            Dim ds1 As DataTable = SQL2.SELECT_FROM_TABLE(dbTables, fields, "lic.LicenseDate", SQL2.OrderBY.DESC, where, filter.PageSize * filter.PageIndex, filter.PageSize)
+            Dim dtLicenseKeys As DataTable = SQL2.SELECT_FROM_TABLE(dbTables, fields, "lic.LicenseDate", SQL2.OrderBY.DESC, where, filter.PageSize * filter.PageIndex, filter.PageSize)
 
             Dim licenses As New ArrayList
-            For Each row As DataRow In ds1.Rows
+            For Each row As DataRow In dtLicenseKeys.Rows
                 licenses.Add(row("LicenseKey"))
             Next
             If licenses.Count = 0 Then
@@ -242,10 +240,10 @@ Partial Public Class Queries2
                 sqlPhones.AppendFormat(" AND (PhoneID LIKE '%{0}%' OR MD5 LIKE '%{0}%')", SqlSafe(filter.PhoneID))
             End If
 
-            Dim ds2 = SQL2.SELECT_FROM_TABLE(pDB_keysLicenseCodesPhoneIDs, "*", "CreatedDate", SQL2.OrderBY.DESC, sqlPhones.ToString, 0)
+            Dim dtPhoneIDs = SQL2.SELECT_FROM_TABLE(pDB_keysLicenseCodesPhoneIDs, "*", "CreatedDate", SQL2.OrderBY.DESC, sqlPhones.ToString, 0)
 
             Dim phoneIDs As New ArrayList
-            For Each row As DataRow In ds2.Rows
+            For Each row As DataRow In dtPhoneIDs.Rows
                 phoneIDs.Add(row("PhoneID"))
             Next
             If phoneIDs.Count = 0 Then
@@ -256,7 +254,7 @@ Partial Public Class Queries2
             sql3.AppendFormat("LicenseKey IN ({0})", HelpersObnorelPublic.Common.ArrayToString(licenses, ",", "'", "'"))
             sql3.AppendFormat(" AND PhoneID IN ({0})", HelpersObnorelPublic.Common.ArrayToString(phoneIDs, ",", "'", "'"))
 
-            Dim ds3 = SQL2.SELECT_FROM_TABLE(pDB_keysLicenseCodesLogs, "*", "CreatedDate", SQL2.OrderBY.DESC, sql3.ToString, 0)
+            Dim dtLogs = SQL2.SELECT_FROM_TABLE(pDB_keysLicenseCodesLogs, "*", "CreatedDate", SQL2.OrderBY.DESC, sql3.ToString, 0)
 
             'NUR Termin-Requests anfügen!
             Dim sql4 As New Text.StringBuilder
@@ -264,18 +262,18 @@ Partial Public Class Queries2
             sql4.AppendFormat(" AND RequestType={0}", CInt(AutoprovConsts.RequestType.requestTermination))
             sql4.Append(" AND YEAR(DateOfTermination)>1899")
 
-            Dim ds4 = SQL2.SELECT_FROM_TABLE(dbTable3, "LicenseKey, DateOfTermination", "", SQL2.OrderBY.None, sql4.ToString, 0)
+            Dim dtTerminations = SQL2.SELECT_FROM_TABLE(dbTable3, "LicenseKey, DateOfTermination", "", SQL2.OrderBY.None, sql4.ToString, 0)
 
-            For Each ferg In ds4.Rows
-                Dim rows As DataRow() = ds1.Select(String.Format("LicenseKey='{0}'", ferg("LicenseKey")))
+            For Each terminationRow In dtTerminations.Rows
+                Dim rows As DataRow() = dtLicenseKeys.Select(String.Format("LicenseKey='{0}'", terminationRow("LicenseKey")))
                 If rows.Count > 0 Then
-                    rows(0).Item("DateOfTermination") = ferg("DateOfTermination")
+                    rows(0).Item("DateOfTermination") = terminationRow("DateOfTermination")
                 End If
             Next
 
-            ds.Tables.Add(ds1)
-            ds.Tables.Add(ds2)
-            ds.Tables.Add(ds3)
+            ds.Tables.Add(dtLicenseKeys)
+            ds.Tables.Add(dtPhoneIDs)
+            ds.Tables.Add(dtLogs)
             ds.Tables.Add(Queries2.Schemes.getSchemesList(True, Nothing))
 
             ds.Tables(0).TableName = dmLicenseKeys

@@ -84,7 +84,7 @@ Partial Public Class Queries2
         End Function
 
         Public Shared Function GetAgents_NamesList() As DataTable
-            Dim where As String = String.Format("Deleted=0 AND isSuperAdmin=0")
+            Dim where As String = "Deleted=0 AND isSuperAdmin=0"
 
             GetAgents_NamesList = SQL2.SELECT_FROM_TABLE(tableName, "GUID, Firstname, Lastname", "Lastname", SQL2.OrderBY.ASC, where, 0)
             GetAgents_NamesList.Columns.Add(New DataColumn("Name", GetType(System.String)))
@@ -213,9 +213,9 @@ Partial Public Class Queries2
                 AND_WhereParam.Add(String.Format("GUID IN ({0})", HelpersObnorelPublic.Common.ArrayToString(filter.AllowedSchemeGUIDs, ",", "'", "'")))
             ElseIf Not String.IsNullOrEmpty(filter.OnlyThisAgentGUID) Then
                 filter.AllowedSchemeGUIDs.Clear()
-                Dim dt As DataRow = SQL2.SELECT_ROW_FROM_TABLE(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.agents), filter.OnlyThisAgentGUID, "GUID", "")
-                If Not dt Is Nothing Then
-                    filter.AllowedSchemeGUIDs = HelpersObnorelPublic.Common.StringToArrayList(CStr(dt("Schemes")), ";", GetType(String))
+                Dim dr As DataRow = SQL2.SELECT_ROW_FROM_TABLE(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.agents), filter.OnlyThisAgentGUID, "GUID", "")
+                If Not dr Is Nothing Then
+                    filter.AllowedSchemeGUIDs = HelpersObnorelPublic.Common.StringToArrayList(CStr(dr("Schemes")), ";", GetType(String))
                 End If
                 If filter.AllowedSchemeGUIDs.Count = 0 Then filter.AllowedSchemeGUIDs.Add("")
                 AND_WhereParam.Add(String.Format("GUID IN ({0})", HelpersObnorelPublic.Common.ArrayToString(filter.AllowedSchemeGUIDs, ",", "'", "'")))

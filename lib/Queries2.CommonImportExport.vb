@@ -149,8 +149,7 @@ Partial Public Class Queries2
                 End Try
             Next
 
-            Dim dataBuff As Byte() = HelpersObnorelPublic.Data.SerializeDataset(DS, True, "PACKAGE_PASSWORD_PLACEHOLDER")
-            Return dataBuff
+            Return HelpersObnorelPublic.Data.SerializeDataset(DS, True, "PACKAGE_PASSWORD_PLACEHOLDER")
         End Function
 
         ' ---------------------------------------------------------------------- 
@@ -281,8 +280,7 @@ Partial Public Class Queries2
                 DS.DataSetName = System.Enum.GetName(GetType(Consts.ImportExport.ExportType), Consts.ImportExport.ExportType.WholeDatabase)
             End If
 
-            Dim dataBuff As Byte() = HelpersObnorelPublic.Data.SerializeDataset(DS, True, "PACKAGE_PASSWORD_PLACEHOLDER")
-            Return dataBuff
+            Return HelpersObnorelPublic.Data.SerializeDataset(DS, True, "PACKAGE_PASSWORD_PLACEHOLDER")
         End Function
 
         Public Shared Sub ExportSchemes(ByRef DS As DataSet, ByVal schemeGUID As String)
@@ -354,9 +352,7 @@ Partial Public Class Queries2
         ' ---------------------------------------------------------------------- 
         Public Shared Function GetLastAutoBackup() As Date
             Dim sqlQ As String = String.Format("SELECT CreatedDate FROM `{0}` WHERE CntTables>0 OR CntRows>0 ORDER BY CreatedDate DESC LIMIT 1", HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.backups_prv))
-            Dim res As Date
-            res = CDate(HelpersObnorelPublic.Common.NotNullValue(HelpersObnorelPublic.SQL2.GetScalar(sqlQ), GetType(Date)))
-            Return res
+            Return CDate(HelpersObnorelPublic.Common.NotNullValue(HelpersObnorelPublic.SQL2.GetScalar(sqlQ), GetType(Date)))
         End Function
 
     End Class
