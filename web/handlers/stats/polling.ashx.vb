@@ -23,8 +23,8 @@ Public Class polling : Implements System.Web.IHttpHandler, IRequiresSessionState
       iInterval = 300
     End If
 
-    Dim result As Global.System.Collections.Generic.List(Of Global.AutoprovLibs.v2.Structures.DB.poll_counter) = Global.Queries2.Stats.Polling.GetPollStats(sSID, iPeriod, iInterval)
-    Global.HelpersObnorelPublic.json.ResponseJSonObject(result)
+    Dim result As List(Of AutoprovLibs.v2.Structures.DB.poll_counter) = Queries2.Stats.Polling.GetPollStats(sSID, iPeriod, iInterval)
+    HelpersObnorelPublic.json.ResponseJSonObject(result)
   End Sub
 
   ReadOnly Property IsReusable() As Boolean Implements IHttpHandler.IsReusable
