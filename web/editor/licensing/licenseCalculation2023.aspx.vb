@@ -72,8 +72,7 @@ Public Class editor_licensing_licenseCalculation2023
     Private Function GetLicenseLevelOfProductName(licenseLevelOfProduct As AutoprovLibs.v2017.Cloud.Enums.LicenseLevelOfProduct) As String
         ' The enum member name becomes the attribute value, and it is compared as text with the
         ' licence level in the XML definitions and the PDF table.
-        Dim s As String = System.Enum.GetName(GetType(AutoprovLibs.v2017.Cloud.Enums.LicenseLevelOfProduct), licenseLevelOfProduct)
-        Return s
+        Return System.Enum.GetName(GetType(AutoprovLibs.v2017.Cloud.Enums.LicenseLevelOfProduct), licenseLevelOfProduct)
     End Function
 
     Private Sub LoadObjects()
@@ -269,8 +268,7 @@ Public Class editor_licensing_licenseCalculation2023
         Dim xmlFileName As String = "extern_scheme_definitions.xml"
         Dim xmlFileFullPath = IO.Path.Combine("C:\NinjaAutoprovAppData\", xmlFileName)
         Dim xmlData As String = InOut.ReadTextData(xmlFileFullPath, ex)
-        Dim externSchemes = HelpersObnorelPublic.Data.XMLtoGeneric(Of AutoprovLibs.v2.Structures.ExternSchemesDefinition)(xmlData, "extern_schemes", Nothing)
-        Return externSchemes
+        Return HelpersObnorelPublic.Data.XMLtoGeneric(Of AutoprovLibs.v2.Structures.ExternSchemesDefinition)(xmlData, "extern_schemes", Nothing)
     End Function
 
     Private Function GetCiscoSchemeDefinitions() As List(Of SchemeDefinition)
@@ -304,8 +302,7 @@ Public Class editor_licensing_licenseCalculation2023
         where.Add(String.Format("SchemeGUID='{0}'", SqlText(schemeGUID)))
         where.Add(String.Format("LicenseLevelOfProduct='{0}'", SqlText(licenseLevelOfProduct)))
         Dim dts As DataTable = SQL2.SELECT_FROM_TABLE(DBTables.license_calculation_cisco_pdf, cols, "", SQL2.OrderBY.NoCustom, where, 0)
-        Dim enties = HelpersObnorelPublic.Data.DataTableToList(Of LICENSE_CALCULATION_CISCO_PDF)(dts)
-        Return enties
+        Return HelpersObnorelPublic.Data.DataTableToList(Of LICENSE_CALCULATION_CISCO_PDF)(dts)
     End Function
 
     Friend Shared Function GetDistinctDates(schemeGUID As String, isLite As Boolean, licenseLevelOfProduct As String) As List(Of Date)

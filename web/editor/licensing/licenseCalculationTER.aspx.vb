@@ -107,8 +107,7 @@ Partial Class editor_licensing_licenseCalculationTER
             Dim fields As String = "InvoiceNumber, CustomerNumber, LicenseKey, LicenseDate, DeletedDate, Billing"
             Dim licenseKeys As Data.DataTable = HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(DBTables.licenseCodes, fields, "", HelpersObnorelPublic.SQL2.OrderBY.None, arP, 0)
 
-            Dim lKeys As List(Of DBGenerics.LicenseKey) = HelpersObnorelPublic.Data.DataTableToList(Of DBGenerics.LicenseKey)(licenseKeys)
-            Return lKeys
+            Return HelpersObnorelPublic.Data.DataTableToList(Of DBGenerics.LicenseKey)(licenseKeys)
         End Function
         Friend Shared Function GetHistory(customerGUID As String,
                                           schemeGUID As String,
@@ -124,8 +123,7 @@ Partial Class editor_licensing_licenseCalculationTER
             arP.Add(String.Format("SchemeGUID='{0}'", SqlText(schemeGUID)))
             arP.Add(String.Format("CreatedDate BETWEEN '{0}' AND '{1}'", strtDate, endDate))
             Dim dtHistory As Data.DataTable = HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(DBTables.requestHistory, "*", "CreatedDate", HelpersObnorelPublic.SQL2.OrderBY.Ascending, arP, 0)
-            Dim thisMonthHistory As List(Of DBGenerics.History) = HelpersObnorelPublic.Data.DataTableToList(Of DBGenerics.History)(dtHistory)
-            Return thisMonthHistory
+            Return HelpersObnorelPublic.Data.DataTableToList(Of DBGenerics.History)(dtHistory)
 
 
         End Function
@@ -139,9 +137,8 @@ Partial Class editor_licensing_licenseCalculationTER
             ' Equality match, so calcMonth must be the same first-of-month value that was stored
             ' with the calculation.
             arP.Add(String.Format("CalculationMonth='{0}'", HelpersObnorelPublic.Common.MySqlDate(calcMonth, False)))
-            Dim dtHistory As Data.DataTable = HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(DBTables.requestCalculation, arP, "")
-            Dim monthCalculation As List(Of DBGenerics.Calculation) = HelpersObnorelPublic.Data.DataTableToList(Of DBGenerics.Calculation)(dtHistory)
-            Return monthCalculation
+            Dim dtCalculation As Data.DataTable = HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(DBTables.requestCalculation, arP, "")
+            Return HelpersObnorelPublic.Data.DataTableToList(Of DBGenerics.Calculation)(dtCalculation)
         End Function
         Friend Shared Function GetHardCopies(customerGUID As String, schemeGUID As String) As List(Of DBGenerics.HardCopy_NODATA)
             ' Only the PDF's byte length is read, not the PDF itself. This list is used to find
@@ -150,10 +147,9 @@ Partial Class editor_licensing_licenseCalculationTER
             Dim arP As New ArrayList
             arP.Add(String.Format("CustomerGUID='{0}'", SqlText(customerGUID)))
             arP.Add(String.Format("SchemeGUID='{0}'", SqlText(schemeGUID)))
-            Dim licenseKeys As Data.DataTable = HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(DBTables.requestCalculationHardcopy, fields, "", HelpersObnorelPublic.SQL2.OrderBY.None, arP, 0)
+            Dim dtHardCopies As Data.DataTable = HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(DBTables.requestCalculationHardcopy, fields, "", HelpersObnorelPublic.SQL2.OrderBY.None, arP, 0)
 
-            Dim hardCopies As List(Of DBGenerics.HardCopy_NODATA) = HelpersObnorelPublic.Data.DataTableToList(Of DBGenerics.HardCopy_NODATA)(licenseKeys)
-            Return hardCopies
+            Return HelpersObnorelPublic.Data.DataTableToList(Of DBGenerics.HardCopy_NODATA)(dtHardCopies)
         End Function
     End Class
     Private Class DBData_Lite
@@ -163,10 +159,9 @@ Partial Class editor_licensing_licenseCalculationTER
             Dim fields As String = "GUID, CalculationMonth, LENGTH(PDF) AS DataLength"
             Dim arP As New ArrayList
             arP.Add(String.Format("SchemeGUID='{0}'", schemeGUID))
-            Dim licenseKeys As Data.DataTable = HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(DBTables.poll_incoming_calculation_lite_pdf, fields, "", HelpersObnorelPublic.SQL2.OrderBY.None, arP, 0)
+            Dim dtHardCopies As Data.DataTable = HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(DBTables.poll_incoming_calculation_lite_pdf, fields, "", HelpersObnorelPublic.SQL2.OrderBY.None, arP, 0)
 
-            Dim hardCopies As List(Of DBGenerics.HardCopy_DATA_INCOMING_POLL_LITE__NODATA) = HelpersObnorelPublic.Data.DataTableToList(Of DBGenerics.HardCopy_DATA_INCOMING_POLL_LITE__NODATA)(licenseKeys)
-            Return hardCopies
+            Return HelpersObnorelPublic.Data.DataTableToList(Of DBGenerics.HardCopy_DATA_INCOMING_POLL_LITE__NODATA)(dtHardCopies)
         End Function
         Friend Shared Function GetDistinctDates(schemeGUID As String) As List(Of Date)
             ' Each row's year and month columns are turned into the first day of that month, so
@@ -200,8 +195,7 @@ Partial Class editor_licensing_licenseCalculationTER
             End With
             Dim asList As ArrayList = HelpersObnorelPublic.SQL2.GetArrayList(strSQL)
 
-            Dim rtrnValue As List(Of String) = asList.Cast(Of String).ToList
-            Return rtrnValue
+            Return asList.Cast(Of String).ToList
         End Function
     End Class
     Private Class DBGenerics
@@ -808,8 +802,7 @@ Partial Class editor_licensing_licenseCalculationTER
         Dim strFILE As String = "extern_scheme_definitions.xml"
         Dim strFILEpath As String = IO.Path.Combine("C:\NinjaAutoprovAppData\", strFILE)
         Dim XMLdata As String = HelpersObnorelPublic.InOut.ReadTextData(strFILEpath, mException)
-        Dim externDefinition As AutoprovLibs.v2.Structures.ExternSchemesDefinition = HelpersObnorelPublic.Data.XMLtoGeneric(Of AutoprovLibs.v2.Structures.ExternSchemesDefinition)(XMLdata, "extern_schemes", Nothing)
-        Return externDefinition
+        Return HelpersObnorelPublic.Data.XMLtoGeneric(Of AutoprovLibs.v2.Structures.ExternSchemesDefinition)(XMLdata, "extern_schemes", Nothing)
     End Function
 
 #End Region
@@ -1177,11 +1170,11 @@ Partial Class editor_licensing_licenseCalculationTER
             ' only shows a cancellation when the year is after 1899, and billing defaults to on.
             Dim dteLicensed As Date = New Date(1899, 12, 31)
             Dim dteDeleted As Date = New Date(1899, 12, 31)
-            Dim dteBilling As Boolean = True
+            Dim billing As Boolean = True
             If licenseKey IsNot Nothing Then
                 dteLicensed = licenseKey.LicenseDate
                 dteDeleted = licenseKey.DeletedDate
-                dteBilling = licenseKey.Billing
+                billing = licenseKey.Billing
             End If
             Dim unitPrice As Double = GetUnitPrice(clcFromLstMnth.Quantity, thisMonthPricing)
             ' Decision order per carried-over row. A termination two months back drops the row. A
@@ -1201,7 +1194,7 @@ Partial Class editor_licensing_licenseCalculationTER
                               .CalculationMonth = calcMonth,
                               .LicenceDate = dteLicensed,
                               .DeletedDate = dteDeleted,
-                              .Billing = dteBilling
+                              .Billing = billing
                               })
             ElseIf historyRenewalMonth_1 IsNot Nothing Then
                 rtrnValue.Add(New DBGenerics.Calculation With {
@@ -1214,7 +1207,7 @@ Partial Class editor_licensing_licenseCalculationTER
                     .CalculationMonth = calcMonth,
                     .LicenceDate = dteLicensed,
                     .DeletedDate = dteDeleted,
-                    .Billing = dteBilling
+                    .Billing = billing
                               })
             Else
                 rtrnValue.Add(New DBGenerics.Calculation With {
@@ -1227,7 +1220,7 @@ Partial Class editor_licensing_licenseCalculationTER
                                               .CalculationMonth = calcMonth,
                                               .LicenceDate = dteLicensed,
                                               .DeletedDate = dteDeleted,
-                                              .Billing = dteBilling
+                                              .Billing = billing
                                               })
             End If
         Next
@@ -1239,11 +1232,11 @@ Partial Class editor_licensing_licenseCalculationTER
             ' request's own creation date instead of the 1899 "no date" value.
             Dim dteLicensed As Date = hst.CreatedDate
             Dim dteDeleted As Date = New Date(1899, 12, 31)
-            Dim dteBilling As Boolean = True
+            Dim billing As Boolean = True
             If lickey IsNot Nothing Then
                 dteLicensed = lickey.LicenseDate
                 dteDeleted = lickey.DeletedDate
-                dteBilling = lickey.Billing
+                billing = lickey.Billing
             End If
 
             Dim unitPrice As Double = GetUnitPrice(hst.Quantity, thisMonthPricing)
@@ -1270,7 +1263,7 @@ Partial Class editor_licensing_licenseCalculationTER
                               .CalculationMonth = calcMonth,
                               .LicenceDate = dteLicensed,
                               .DeletedDate = dteDeleted,
-                              .Billing = dteBilling
+                              .Billing = billing
                               })
             End If
         Next
@@ -1394,7 +1387,7 @@ Partial Class editor_licensing_licenseCalculationTER
             Dim customer As String
             Dim fileName As String
             Dim scheme As String
-            Dim data2() As Byte = HelpersObnorelPublic.SQL2.SELECT_SCALAR_FROM_TABLE(tblQuery, "PDF", String.Format("GUID='{0}'", pdfGUID), GetType(Byte))
+            Dim pdfData() As Byte = HelpersObnorelPublic.SQL2.SELECT_SCALAR_FROM_TABLE(tblQuery, "PDF", String.Format("GUID='{0}'", pdfGUID), GetType(Byte))
             Dim year As String = Request.QueryString("y")
             Dim mnth As String = Request.QueryString("m")
             customer = Request.QueryString("cus")
@@ -1404,7 +1397,7 @@ Partial Class editor_licensing_licenseCalculationTER
             fileName = RemoveInvalidFileNameChars(String.Format("{0}_{1}_{2}_{3}.pdf", year, mnth, customer, scheme))
             fileName = Replace(fileName, " ", "_")
 
-            HelpersObnorelPublic.HTTP.ResponseBYTE(data2, fileName, HelpersObnorelPublic.HTTP.ResponseType.ATTACHMENT, Nothing, False, False)
+            HelpersObnorelPublic.HTTP.ResponseBYTE(pdfData, fileName, HelpersObnorelPublic.HTTP.ResponseType.ATTACHMENT, Nothing, False, False)
         End If
     End Sub
     ''' <summary>
@@ -1457,23 +1450,23 @@ Partial Class editor_licensing_licenseCalculationTER
         js.Append(mBreak & "}")
 
 
-        Dim strr As New Text.StringBuilder
+        Dim strSuccess As New Text.StringBuilder
         ' The handler's reply "1" means removed. On that reply the clicked month's cell fades out
         ' and is removed from the table.
-        strr.Append("if (parseInt(data)==1) {")
-        strr.Append("    caller.closest('td').fadeOut('slow', function(){")
-        strr.Append("            $(this).remove();")
-        strr.Append("            appendToCosole('Calculation for month {0}/{1} removed successfuly'.format($month, $year), false);")
-        strr.Append("        });")
-        strr.Append("} else {")
-        strr.Append("    appendToCosole('Could not remove calculation for month {0}/{1}'.format($month, $year), true)")
-        strr.Append("}")
+        strSuccess.Append("if (parseInt(data)==1) {")
+        strSuccess.Append("    caller.closest('td').fadeOut('slow', function(){")
+        strSuccess.Append("            $(this).remove();")
+        strSuccess.Append("            appendToCosole('Calculation for month {0}/{1} removed successfuly'.format($month, $year), false);")
+        strSuccess.Append("        });")
+        strSuccess.Append("} else {")
+        strSuccess.Append("    appendToCosole('Could not remove calculation for month {0}/{1}'.format($month, $year), true)")
+        strSuccess.Append("}")
 
         Dim strURL As String = ResolveUrl("../../handlers/removeCalculation.ashx")
         Dim strErr As String = "appendToCosole('Handler request error: ' + xhr.statusText, true);"
         Dim strParam As String = "guid:guid"
         js.Append(mBreak & "function removeCalculation(guid, caller) {")
-        js.Append(HelpersObnorelPublic.jQuery.jQueryAjax(strURL, 5, strParam, strr.ToString, strErr, ""))
+        js.Append(HelpersObnorelPublic.jQuery.jQueryAjax(strURL, 5, strParam, strSuccess.ToString, strErr, ""))
         js.Append(mBreak & "}")
 
         js.AppendLine()

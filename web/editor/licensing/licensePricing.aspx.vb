@@ -182,7 +182,7 @@ Partial Class editor_licensing_licensePricing
         If TypeOf e.Item Is GridDataItem Then
             Dim item As GridDataItem = CType(e.Item, GridDataItem)
             If item.IsInEditMode Then
-                Dim edititem As GridEditableItem = CType(item, GridEditableItem)
+                Dim edititem As GridEditableItem = item
                 Dim editManager As GridEditManager = edititem.EditManager
 
                 ' LOWER QUANTITY LIMIT
