@@ -88,9 +88,9 @@ Public Class editor_phone_params_brandFiles
 
             'check rights
             With vars.agent
-                PageRights.HasPageRights(vars.agent, 81, 82,
+                PageRights.HasPageRights(vars.agent, Rights.SoftwareShow, Rights.SoftwareEdit,
                                          "You are not allowed to see this page!", Nothing)
-                _rightEdit = PageRights.HasRight(vars.agent, 82)
+                _rightEdit = PageRights.HasRight(vars.agent, Rights.SoftwareEdit)
             End With
 
             'scripts

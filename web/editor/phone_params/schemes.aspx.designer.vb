@@ -41,7 +41,7 @@ Partial Public Class editor_phone_params_schemes
     Protected WithEvents hid_ExportSchemeGUID As Global.System.Web.UI.WebControls.HiddenField
 
     '''<summary>
-    '''_btn_Brands control.
+    '''___btn_Brands control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.

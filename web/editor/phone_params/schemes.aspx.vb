@@ -512,25 +512,25 @@ Partial Class editor_phone_params_schemes
 
         sGUID = Request.Form(hid_ExportSchemeGUID.UniqueID)
         If sGUID > "" Then
-            Dim enuParams As Boolean
-            Dim enuGroups As Boolean
+            Dim bAccounts As Boolean
+            Dim bGroups As Boolean
             Dim cScheme As String
 
             cScheme = ""
-            enuGroups = False
-            enuParams = False
+            bGroups = False
+            bAccounts = False
             Select Case Request.Form(rad_DuplicateScheme.UniqueID)
                 Case CStr(enuDuplicateSchemeMethod.Schemes_Params)
-                    enuGroups = False
-                    enuParams = False
+                    bGroups = False
+                    bAccounts = False
                 Case CStr(enuDuplicateSchemeMethod.Schemes_Params_Groups)
-                    enuGroups = True
-                    enuParams = False
+                    bGroups = True
+                    bAccounts = False
                 Case CStr(enuDuplicateSchemeMethod.Schemes_Params_Groups_Accounts)
-                    enuGroups = True
-                    enuParams = True
+                    bGroups = True
+                    bAccounts = True
             End Select
-            If Queries2.Schemes.duplicateScheme(sGUID, cScheme, enuGroups, enuParams) Then
+            If Queries2.Schemes.duplicateScheme(sGUID, cScheme, bGroups, bAccounts) Then
                 If vars.agent.AgentType = AgentType.AgentCOPTweaked Then
                     vars.agent.Schemes.Add(cScheme)
                     Queries2.Agents.UpdateSchemes(vars.agent.GUID, HelpersObnorelPublic.Common.ArrayToString(vars.agent.Schemes, ";"))
@@ -726,10 +726,10 @@ Partial Class editor_phone_params_schemes
 
         Select Case e.CommandName
             Case "InitInsert"
-                CType(e.Item.OwnerTableView, Telerik.Web.UI.GridTableViewBase).OwnerGrid.EditIndexes.Clear()
+                e.Item.OwnerTableView.OwnerGrid.EditIndexes.Clear()
             Case _commPollReload
-                Dim recordCount As Integer = CInt(e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)(_i_pollTimer))
-                AutoprovLibs.v2.Queries.PollReload.SetReloadPoll(sGUID, "", "", recordCount)
+                Dim pollTimer As Integer = CInt(e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)(_i_pollTimer))
+                AutoprovLibs.v2.Queries.PollReload.SetReloadPoll(sGUID, "", "", pollTimer)
                 DialogBox.ShowDialogBox(_a_PollReload, True, 3)
             Case _commDuplicate
             Case _commExport
@@ -753,7 +753,7 @@ Partial Class editor_phone_params_schemes
         End Select
 
         If bReset Then
-            CType(e.Item.OwnerTableView, Telerik.Web.UI.GridTableViewBase).OwnerGrid.Rebind()
+            e.Item.OwnerTableView.OwnerGrid.Rebind()
             If HelpersAutoprov.Application.v2.ReloadAutoprovAppicationData(AutoprovSharedLibs.Enums.Services.ServiceType.PollAck) Then
                 _a_dataSaved += "<br>Poll data reloaded... OK"
             End If
@@ -780,8 +780,8 @@ Partial Class editor_phone_params_schemes
         Dim v_validUntil As Date
         Dim v_pollTimer As Integer
         Dim v_pollIndex As AutoprovConsts.Polls
-        Dim btn_img As HtmlGenericControl
-        Dim btn_GUID As CheckBox
+        Dim btn_copyGUID As HtmlGenericControl
+        Dim cbox_DisablePoll As CheckBox
         Dim c_brandId As Integer
         Dim _skipLicenseDateCheck As Boolean
 
@@ -790,22 +790,22 @@ Partial Class editor_phone_params_schemes
 
         ' The cell and the scripts that show the description as HTML get it as text.
         dItem(_i_Description).Text = HttpUtility.HtmlEncode(HttpUtility.HtmlDecode(dItem(_i_Description).Text))
-        _description = HttpUtility.JavaScriptStringEncode(CStr(dItem(_i_Description).Text))
+        _description = HttpUtility.JavaScriptStringEncode(dItem(_i_Description).Text)
         v_validUntil = CDate(dItem(_i_validUntil).Text)
         v_maxLicences = CInt(dItem(_i_maxLicences).Text)
 
-        btn_img = New HtmlGenericControl("button")
-        With btn_img
+        btn_copyGUID = New HtmlGenericControl("button")
+        With btn_copyGUID
             .InnerHtml = _i_GUID
             .Attributes.Add("class", "clipboard")
             .Attributes.Add("data-clipboard-text", schemeGUID)
             .Style.Add("font-size", "80%")
         End With
-        dItem(_comm_copyGUID).Controls.Add(btn_img)
+        dItem(_comm_copyGUID).Controls.Add(btn_copyGUID)
 
         If dItem(_i_DisablePoll).HasControls AndAlso TypeOf dItem(_i_DisablePoll).Controls(0) Is CheckBox Then
-            btn_GUID = CType(dItem(_i_DisablePoll).Controls(0), CheckBox)
-            btn_GUID.Checked = Not btn_GUID.Checked
+            cbox_DisablePoll = CType(dItem(_i_DisablePoll).Controls(0), CheckBox)
+            cbox_DisablePoll.Checked = Not cbox_DisablePoll.Checked
         End If
 
         v_pollTimer = 0
