@@ -29,7 +29,7 @@ Partial Class editor_stats_statsAllDEV
 #End Region
 
 #Region "Page events handlers"
-    Private Sub editor_stats_statsDEV_Init(sender As Object, e As System.EventArgs) Handles Me.Init
+    Private Sub editor_stats_statsAllDEV_Init(sender As Object, e As System.EventArgs) Handles Me.Init
         _initPage()
     End Sub
 #End Region
