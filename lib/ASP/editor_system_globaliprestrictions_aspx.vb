@@ -36,8 +36,7 @@ Public Class editor_system_globaliprestrictions_aspx
         Get
             ' This matches AutoEventWireUp="false". Page_Load and other Page_ methods are not
             ' bound by name, so handlers in the code-behind need Handles clauses.
-            Dim autoEventWireup As Boolean = false
-            Return autoEventWireup
+            Return false
         End Get
     End Property
     

@@ -71,7 +71,7 @@ Partial Class editor_system_GlobalIPRestrictions
     End Class
 
     ' Is called before any controls are read. This is the correct place to set some properties e.g. MasterPageFile ...
-    Private Sub editor_licensing_API_IPpRestrictions_Init(sender As Object, e As EventArgs) Handles Me.Init
+    Private Sub editor_system_GlobalIPRestrictions_Init(sender As Object, e As EventArgs) Handles Me.Init
         _initPage()
     End Sub
 

@@ -47,8 +47,8 @@ Public Class editor_system_license
             Response.Redirect("../../editor/builder/error.aspx")
         End If
         With vars.agent
-            _rightShow = HelpersObnorelPublic.PageRights.HasRight(vars.agent, 95)
-            _rightEdit = HelpersObnorelPublic.PageRights.HasRight(vars.agent, 96)
+            _rightShow = HelpersObnorelPublic.PageRights.HasRight(vars.agent, Enums.Rights.LicenseShow)
+            _rightEdit = HelpersObnorelPublic.PageRights.HasRight(vars.agent, Enums.Rights.LicenseEdit)
             HelpersObnorelPublic.PageRights.HasPageRights(vars.agent, _rightShow, _rightEdit, "You are not allowed to see this page!", Nothing)
         End With
         ' LoadLabels needs vars.Language and fills _t_pageTitle, so it has to run after the
@@ -223,8 +223,8 @@ Public Class editor_system_license
                 ' column of the Licensing row.
                 If _license.Licensing.RequestRemoteIPs.Count > 0 Then
                     _sbLicensingIPs.Append("<table cellpadding=""0"" cellspacing=""0"">")
-                    For Each InfernalIP As String In _license.Licensing.RequestRemoteIPs
-                        _sbLicensingIPs.AppendFormat("<tr><td style=""width:16px""></td><td style=""padding-left:8px;font-weight:bold"">{0}</td></tr>", InfernalIP)
+                    For Each _remoteIP As String In _license.Licensing.RequestRemoteIPs
+                        _sbLicensingIPs.AppendFormat("<tr><td style=""width:16px""></td><td style=""padding-left:8px;font-weight:bold"">{0}</td></tr>", _remoteIP)
                     Next
                     _sbLicensingIPs.Append("</table>")
                     Me.licenseInfoAppend(_sb, "", _sbLicensingIPs.ToString)
@@ -296,13 +296,13 @@ Public Class editor_system_license
         End If
         lbl_licenseInfo.Text = _sb.ToString
     End Sub
-    Private Sub licenseInfoAppend(ByRef licInfo As Text.StringBuilder, ByVal text1 As String, ByVal text2 As String)
+    Private Sub licenseInfoAppend(ByRef licInfo As Text.StringBuilder, ByVal infoName As String, ByVal infoValue As String)
         ' An empty label becomes a non-breaking space so the cell keeps its height. Any other
         ' label gets " :" appended.
-        text1 = IIf(text1 = "", "&nbsp;", String.Format("{0}&nbsp;:", text1))
+        infoName = IIf(infoName = "", "&nbsp;", String.Format("{0}&nbsp;:", infoName))
         licInfo.Append("<tr>")
-        licInfo.AppendFormat("<td class='{0}'>{1}</td>", _css_license_info_name, text1)
-        licInfo.AppendFormat("<td class='{0}'>{1}</td>", _css_license_info_value, text2)
+        licInfo.AppendFormat("<td class='{0}'>{1}</td>", _css_license_info_name, infoName)
+        licInfo.AppendFormat("<td class='{0}'>{1}</td>", _css_license_info_value, infoValue)
         licInfo.Append("</tr>")
     End Sub
     Private Function drawLicBrandTR(ByVal brand As AutoprovLibs.ServerLicense.LicBrand) As String
